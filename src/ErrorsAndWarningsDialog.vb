@@ -1,0 +1,59 @@
+Public Class ErrorsAndWarningsDialog
+
+    Public Sub New()
+
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+        Dim ErrC As Integer = Logger.Errors().Count()
+        Dim WarnC As Integer = Logger.Warnings().Count()
+        ' Tabs are looked up by position, so the errors page must stay first and the warnings page
+        ' second in the designer.
+        Dim errTab As TabPage = EWTabControl.TabPages(0)
+        Dim warnTab As TabPage = EWTabControl.TabPages(1)
+
+        ' These titles replace the designer's "Errors(0)" and "Warnings(0)" with counts read once,
+        ' when the dialog is built.
+        errTab.Text = "Errors (" + ErrC.ToString() + ")"
+        warnTab.Text = "Warnings (" + WarnC.ToString() + ")"
+
+        Dim errEnum As System.Collections.Specialized.StringEnumerator = Logger.Errors().GetEnumerator()
+        Dim warnEnum As System.Collections.Specialized.StringEnumerator = Logger.Warnings().GetEnumerator()
+        ' Assumes the RichTextBox is each page's first control, so adding another control ahead of
+        ' it breaks this cast.
+        Dim errText As RichTextBox = errTab.Controls(0)
+        Dim warnText As RichTextBox = warnTab.Controls(0)
+
+        Dim count As Integer = 1
+        Dim count2 As Integer = 1
+
+        ' Each entry gets an "@ " prefix and a blank line after it, so the text starts with a
+        ' blank line even when the log is empty.
+        Dim lmname As String = vbCrLf
+        Dim lmname2 As String = vbCrLf
+        While errEnum.MoveNext()
+            lmname = lmname + "@ " + errEnum.Current + vbCrLf + vbCrLf
+            count = count + 1
+        End While
+        errText.Text = lmname
+        While warnEnum.MoveNext()
+            lmname2 = lmname2 + "@ " + warnEnum.Current + vbCrLf + vbCrLf
+            count2 = count2 + 1
+        End While
+        warnText.Text = lmname2
+
+    End Sub
+
+    Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+    End Sub
+
+    Private Sub Cancel_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Me.DialogResult = DialogResult.Cancel
+        Me.Close()
+    End Sub
+
+    Private Sub ErrorsAndWarningsDialog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+
+    End Sub
+End Class
