@@ -1,4 +1,4 @@
-Imports Interop.StarUML
+Imports StarUML
 Public Class CodeGenerator
 
     ''' <summary>
@@ -612,7 +612,7 @@ Public Class CodeGenerator
             End If
 
             fieldName = a.name
-            initValue = a.InitialValue()
+            initValue = a.InitialValue
             ' Nothing means no initializer. Otherwise " = value" is appended after the name.
             If initValue Is Nothing Then
                 initValue = ""

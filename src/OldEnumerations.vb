@@ -34,3 +34,19 @@ Public Enum Persistence As UInt32
     TRANSITORY = 1  'aka "Temporary"
     PERSISTENT = 2
 End Enum
+
+''' <summary>
+''' The action ids that StarUML passes to DoMenuAction for the add-in's menu items.
+''' </summary>
+Public Enum TorvoRixAddinMenuActionsEnum
+    mnuCheckAndGenerateJava
+    mnuGenerateJava
+    mnuCheck
+    mnuCopyInheritedMethods
+    mnuAutoNaming
+    mnuShowGuid
+    mnuHelp
+    mnuGenerateLOISCode
+    mnuGenerateObjects
+    mnuGenerateObjectsSpecific
+End Enum

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Java class names and paths used when generating server code.
 ''' </summary>
-Public Class SOLoistClassesTable
+Partial Public Class SOLoistClassesTable
 
     ''' <summary>
     ''' These paths are read from TaggedValueFetcher once, during type initialization, not on each

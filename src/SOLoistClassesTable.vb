@@ -4,15 +4,13 @@
 ''' passed to the import list. Each name must stay equal to the last segment of its path, or the
 ''' generated code will name a type its imports do not bring in.
 ''' </summary>
-Public Class SOLoistClassesTable
+Partial Public Class SOLoistClassesTable
     Public Const SOLOIST_OBJECT_ID_CLASS_NAME  As String = "SOLoistObjectID" 
     Public Const SOLOIST_OBJECT_ID_CLASS_PATH  As String = "rs.prinevik.soloist.datamanagers.SOLoistObjectID" 
 
     ''' <summary>
     ''' Parameter type of the generated protected load constructor (objID).
     ''' </summary>
-    Public Const IOBJECT_ID_CLASS_NAME  As String = "IObjectID" 
-    Public Const IOBJECT_ID_CLASS_PATH  As String = "rs.prinevik.soloist.datamanagers.IObjectID" 
 
     Public Const IOBJECT_CLASS_NAME As String = "IObject"
     Public Const IOBJECT_CLASS_PATH As String = "rs.prinevik.soloist.datamanagers.IObject"
@@ -28,7 +26,6 @@ Public Class SOLoistClassesTable
     ''' renaming the name constant alone changes nothing in the output.
     ''' </summary>
     Public Const OBJECT_OF_CLASS_CLASS_NAME As String = "ObjectOfClass"
-    Public Const OBJECT_OF_CLASS_CLASS_PATH As String = "rs.prinevik.soloist.datamanagers.ObjectOfClass"
 
     Public Const I_OBJECT_OF_CLASS_CLASS_NAME As String = "IObjectOfClass"
     Public Const I_OBJECT_OF_CLASS_CLASS_PATH As String = "rs.prinevik.soloist.datamanagers.IObjectOfClass"
@@ -44,7 +41,6 @@ Public Class SOLoistClassesTable
     ''' literal and imports this path.
     ''' </summary>
     Public Const ACTION_EXECUTION_FAILED_EXCEPTION_CLASS_NAME  As String = "ActionExecutionFailedException" 
-    Public Const ACTION_EXECUTION_FAILED_EXCEPTION_CLASS_PATH  As String = "rs.prinevik.soloist.exceptions.ActionExecutionFailedException" 
 
     Public Const SOLOIST_EXCEPTION_CLASS_NAME  As String = "SOLoistException" 
     Public Const SOLOIST_EXCEPTION_CLASS_PATH  As String = "rs.prinevik.soloist.exceptions.SOLoistException" 
@@ -56,29 +52,23 @@ Public Class SOLoistClassesTable
     ''' Imported for any attribute whose type is not set.
     ''' </summary>
     Public Const SOLOIST_TEXT_CLASS_NAME  As String = "SOLoistText" 
-    Public Const SOLOIST_TEXT_CLASS_PATH  As String = "rs.prinevik.soloist.datamanagers.SOLoistText" 
 
     ''' <summary>
     ''' This path and the one below are imported once per persistent association end.
     ''' </summary>
     Public Const I_ASSOCIATION_END_INSTANCE_CLASS_NAME  As String = "IAssociationEndInstance" 
-    Public Const I_ASSOCIATION_END_INSTANCE_CLASS_PATH  As String = "rs.prinevik.soloist.datamanagers.IAssociationEndInstance" 
 
     Public Const SOLOIST_ASSOCIATION_END_INSTANCE_CLASS_NAME  As String = "SOLoistAssociationEndInstance" 
-    Public Const SOLOIST_ASSOCIATION_END_INSTANCE_CLASS_PATH  As String = "rs.prinevik.soloist.datamanagers.SOLoistAssociationEndInstance" 
     
     ''' <summary>
     ''' Imported for every generated enumeration.
     ''' </summary>
-    Public Const SOLOIST_ENUMERATION_INSTANCE_CLASS_NAME  As String = "SOLoistEnumerationInstance" 
     Public Const SOLOIST_ENUMERATION_INSTANCE_CLASS_PATH  As String = "rs.prinevik.soloist.datamanagers.SOLoistEnumerationInstance" 
 
     ''' <summary>
     ''' Parameter type of the generated protected (req) constructor. makeConstructorBody also writes
     ''' this class name as a literal.
     ''' </summary>
-    Public Const SOLOIST_CREATE_INSTANCE_REQUEST_CLASS_NAME As String = "SOLoistCreateInstanceRequest"
-    Public Const SOLOIST_CREATE_INSTANCE_REQUEST_CLASS_PATH As String = "rs.prinevik.soloist.sessionadapters.requests.SOLoistCreateInstanceRequest"
 
     Public Const SOLOIST_REQUEST_CLASS_NAME As String = "SOLoistRequest"
     Public Const SOLOIST_REQUEST_CLASS_PATH As String = "rs.prinevik.soloist.sessionadapters.requests.SOLoistRequest"
@@ -119,14 +109,11 @@ Public Class SOLoistClassesTable
     ''' <summary>
     ''' Every generated attribute field is declared as IAttributeValue&lt;T&gt;.
     ''' </summary>
-    Public Const I_ATTRIBUTE_VALUE_CLASS_NAME As String = "IAttributeValue"
-    Public Const I_ATTRIBUTE_VALUE_CLASS_PATH As String = "rs.prinevik.soloist.datamanagers.IAttributeValue"
 
     ''' <summary>
     ''' Field initializers write "SOLoistAttributeValue" as a literal, and fillConstructors imports
     ''' this path.
     ''' </summary>
     Public Const SOLOIST_ATTRIBUTE_VALUE_CLASS_NAME As String = "SOLoistAttributeValue"
-    Public Const SOLOIST_ATTRIBUTE_VALUE_CLASS_PATH As String = "rs.prinevik.soloist.datamanagers.SOLoistAttributeValue"
 
 End Class

@@ -9,13 +9,11 @@ Public Class SPFileReader
     Private cleared As Boolean = False
 
     ''' <summary>
-    ''' Any failure other than a missing file surfaces as FatalException, and the path is
-    ''' lower-cased before use.
+    ''' Any failure other than a missing file surfaces as FatalException.
     ''' </summary>
     Public Sub New(ByVal fullPath As String)
         Dim dirname As String
         'open file and create necessary folder for the file
-        fullPath = fullPath.ToLower 'this alleviates the problem of casing
         'using FatalException, the user will know right away where to look for problems
         Try
             ' A missing folder is created even though the file is only read.
