@@ -687,7 +687,7 @@ Public Overrides Function visitAssociationClass(ByVal assocclaz As IUMLAssociati
         Dim bytesDef() As Byte = def.ToByteArray()
         Dim i As Integer
         For i = 0 To 15
-            bytesDef.SetValue(0, i)
+            bytesDef.SetValue(CByte(0), i)
         Next
 
         ' The first 16 decoded bytes become the Guid in the byte order expected by the

@@ -1,0 +1,182 @@
+Imports StarUML
+
+''' <summary>
+''' The sample model that the example runs the add-in's jobs on, built through the host's factory.
+''' </summary>
+Public Module SampleModel
+
+    Private Function Named(Of T As IUMLModelElement)(ByVal element As T, ByVal name As String) As T
+        element.Name = name
+        Return element
+    End Function
+
+    Private Function AddAttribute(ByVal f As IUMLFactory, ByVal owner As IUMLClassifier, ByVal name As String, ByVal type As String, Optional ByVal initial As String = Nothing) As IUMLAttribute
+        Dim attr As IUMLAttribute = Named(f.CreateAttribute(owner), name)
+        attr.TypeExpression = type
+        attr.InitialValue = initial
+        Return attr
+    End Function
+
+    Private Function AddOperation(ByVal f As IUMLFactory, ByVal owner As IUMLClassifier, ByVal name As String, ByVal returnType As String, ParamArray ByVal params As String()) As IUMLOperation
+        Dim oper As IUMLOperation = Named(f.CreateOperation(owner), name)
+        For Each param As String In params
+            Dim p As IUMLParameter = Named(f.CreateParameter(oper), param.Split(":"c)(0))
+            p.TypeExpression = param.Split(":"c)(1)
+        Next
+        If returnType IsNot Nothing Then
+            Dim ret As IUMLParameter = f.CreateParameter(oper)
+            ret.DirectionKind = UMLParameterDirectionKind.pdkReturn
+            ret.TypeExpression = returnType
+        End If
+        Return oper
+    End Function
+
+    Private Function AddSlot(ByVal f As IUMLFactory, ByVal obj As IUMLObject, ByVal attr As IUMLAttribute, ByVal value As String) As IUMLAttributeLink
+        Dim slot As IUMLAttributeLink = f.CreateAttributeLink(obj, attr)
+        slot.ValueExpression = value
+        Return slot
+    End Function
+
+    ''' <summary>
+    ''' Package shop holds the classes, interfaces, enumeration and associations; package orders holds
+    ''' objects of them, their slots, links and a dependency.
+    ''' </summary>
+    Public Function Build(ByVal f As IUMLFactory, ByVal codeGenerationPath As String) As IUMLModel
+        Dim model As IUMLModel = f.CreateModel("Model")
+        CType(model, UMLModel).IncludeProfile("TorvoRix")
+        model.SetTaggedValueAsString("TorvoRix", "DomainTagSet", "CodeGenerationPath", codeGenerationPath)
+
+        Dim shop As IUMLPackage = Named(f.CreatePackage(model), "shop")
+        Dim priced As IUMLInterface = Named(f.CreateInterface(shop), "Priced")
+        AddOperation(f, priced, "price", "double")
+
+        Dim product As IUMLClass = Named(f.CreateClass(shop), "Product")
+        product.IsAbstract = True
+        AddAttribute(f, product, "title", "String")
+        AddOperation(f, product, "describe", "String", "verbose:boolean").IsAbstract = True
+
+        Dim book As IUMLClass = Named(f.CreateClass(shop), "Book")
+        Dim isbn As IUMLAttribute = AddAttribute(f, book, "isbn", "String")
+        f.CreateGeneralization(shop, book, product)
+        f.CreateRealization(shop, book, priced)
+
+        Dim status As IUMLEnumeration = Named(f.CreateEnumeration(shop), "Status")
+        Named(f.CreateEnumerationLiteral(status), "NEW")
+        Named(f.CreateEnumerationLiteral(status), "PAID")
+
+        Dim customer As IUMLClass = Named(f.CreateClass(shop), "Customer")
+        Dim customerName As IUMLAttribute = AddAttribute(f, customer, "name", "String")
+        AddAttribute(f, customer, "vip", "Boolean", "false")
+        AddAttribute(f, customer, "nickname", Nothing)
+
+        Dim order As IUMLClass = Named(f.CreateClass(shop), "Order")
+        Dim count As IUMLAttribute = AddAttribute(f, order, "count", "Integer", "1")
+        Dim orderStatus As IUMLAttribute = AddAttribute(f, order, "status", Nothing, "NEW")
+        orderStatus.Type_ = status
+        AddAttribute(f, order, "notes", "String[*]")
+        AddOperation(f, order, "total", "double", "discount:double")
+        AddOperation(f, order, "constructor", Nothing)
+        AddOperation(f, order, "destructor", Nothing)
+
+        Dim session As IUMLClass = Named(f.CreateClass(shop), "Session")
+        session.SetTaggedValueAsString("TorvoRix", "ClassTagSet", "Persistence", "TRANSITORY")
+        AddAttribute(f, session, "token", "String")
+
+        ' Left without names and multiplicities, for auto naming.
+        f.CreateAssociation(shop, order, customer)
+        Dim items As IUMLAssociation = Named(f.CreateAssociation(shop, order, book), "items")
+        Named(items.GetConnectionAt(0), "order").Multiplicity = "1"
+        Named(items.GetConnectionAt(1), "books").Multiplicity = "*"
+        items.GetConnectionAt(1).Ordering = UMLOrderingKind.okOrdered
+        Dim sessions As IUMLAssociation = Named(f.CreateAssociation(shop, customer, session), "sessions")
+        Named(sessions.GetConnectionAt(0), "owner").Multiplicity = "1"
+        Named(sessions.GetConnectionAt(1), "session").Multiplicity = "0..1"
+
+        Dim orders As IUMLPackage = Named(f.CreatePackage(model), "orders")
+        orders.SetTaggedValueAsString("UMLStandard", "Default", "Implementation", IO.Path.Combine(codeGenerationPath, "orders") & IO.Path.DirectorySeparatorChar)
+        Dim order1 As IUMLObject = Named(f.CreateObject(orders, order), "order1")
+        order1.StereotypeName = "return"
+        AddSlot(f, order1, count, "2")
+        AddSlot(f, order1, orderStatus, "PAID")
+        Dim ann As IUMLObject = Named(f.CreateObject(orders, customer), "ann")
+        AddSlot(f, ann, customerName, """Ann""")
+        Dim book1 As IUMLObject = Named(f.CreateObject(order1, book), "book1")
+        AddSlot(f, book1, isbn, """978-0""")
+        f.CreateLink(orders, order1, ann)
+        Dim line As IUMLLink = f.CreateLink(order1, order1, book1)
+        Named(line.GetConnectionAt(0), "order")
+        Named(line.GetConnectionAt(1), "books")
+        Named(f.CreateDependency(orders, ann, order1), "placed/pay/amount")
+        Return model
+    End Function
+
+    Private Function Children(ByVal element As Object) As List(Of IUMLModelElement)
+        Dim list As New List(Of IUMLModelElement)
+        If TypeOf element Is IUMLPackage Then
+            For i As Integer = 0 To element.GetOwnedElementCount() - 1
+                list.Add(element.GetOwnedElementAt(i))
+            Next
+        End If
+        If TypeOf element Is IUMLClassifier Then
+            For i As Integer = 0 To element.GetAttributeCount() - 1
+                list.Add(element.GetAttributeAt(i))
+            Next
+            For i As Integer = 0 To element.GetOperationCount() - 1
+                list.Add(element.GetOperationAt(i))
+            Next
+        End If
+        If TypeOf element Is IUMLEnumeration Then
+            For i As Integer = 0 To element.GetLiteralCount() - 1
+                list.Add(element.GetLiteralAt(i))
+            Next
+        End If
+        If TypeOf element Is IUMLOperation Then
+            For i As Integer = 0 To element.GetParameterCount() - 1
+                list.Add(element.GetParameterAt(i))
+            Next
+        End If
+        If TypeOf element Is IUMLAssociation OrElse TypeOf element Is IUMLLink Then
+            list.Add(element.GetConnectionAt(0))
+            list.Add(element.GetConnectionAt(1))
+        End If
+        If TypeOf element Is IUMLObject Then
+            For i As Integer = 0 To element.GetSlotCount() - 1
+                list.Add(element.GetSlotAt(i))
+            Next
+            For i As Integer = 0 To element.GetOwnedInstanceCount() - 1
+                list.Add(element.GetOwnedInstanceAt(i))
+            Next
+            For i As Integer = 0 To element.GetOwnedLinkCount() - 1
+                list.Add(element.GetOwnedLinkAt(i))
+            Next
+        End If
+        Return list
+    End Function
+
+    ''' <summary>The first element, in model order, with that name.</summary>
+    Public Function Find(ByVal element As IUMLModelElement, ByVal name As String) As IUMLModelElement
+        If element.Name = name Then Return element
+        For Each child As IUMLModelElement In Children(element)
+            Dim found As IUMLModelElement = Find(child, name)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>One line an element: pathname, class name, type and multiplicity where it has them.</summary>
+    Public Sub Print(ByVal element As Object, ByVal indent As String)
+        Dim line As String = indent & element.Pathname & "  " & element.GetClassName()
+        If TypeOf element Is IUMLAttribute OrElse TypeOf element Is IUMLParameter Then
+            line &= "  type=" & If(element.Type_ IsNot Nothing, element.Type_.Name, element.TypeExpression)
+        End If
+        If TypeOf element Is IUMLAttribute OrElse TypeOf element Is IUMLAssociationEnd Then
+            line &= "  multiplicity=" & element.Multiplicity
+        End If
+        If TypeOf element Is IUMLAttributeLink Then line &= "  " & element.Attribute.Name & "=" & element.ValueExpression
+        Console.WriteLine(line)
+        For Each child As IUMLModelElement In Children(element)
+            Print(child, indent & "  ")
+        Next
+    End Sub
+
+End Module
