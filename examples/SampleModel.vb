@@ -38,8 +38,9 @@ Public Module SampleModel
     End Function
 
     ''' <summary>
-    ''' Package shop holds the classes, interfaces, enumeration and associations; package orders holds
-    ''' objects of them, their slots, links and a dependency.
+    ''' Package shop holds plain Java classes, interfaces, an enumeration and associations; package
+    ''' billing holds SOLoist classes; package orders holds objects of the shop classes, their slots,
+    ''' links and a dependency.
     ''' </summary>
     Public Function Build(ByVal f As IUMLFactory, ByVal codeGenerationPath As String) As IUMLModel
         Dim model As IUMLModel = f.CreateModel("Model")
@@ -57,8 +58,16 @@ Public Module SampleModel
 
         Dim book As IUMLClass = Named(f.CreateClass(shop), "Book")
         Dim isbn As IUMLAttribute = AddAttribute(f, book, "isbn", "String")
+        AddOperation(f, book, "describe", "String", "verbose:boolean")
+        AddOperation(f, book, "price", "double")
         f.CreateGeneralization(shop, book, product)
         f.CreateRealization(shop, book, priced)
+
+        ' Abstract, so that its Java compiles before Copy inherited methods gives it describe and price.
+        Dim ebook As IUMLClass = Named(f.CreateClass(shop), "Ebook")
+        ebook.IsAbstract = True
+        f.CreateGeneralization(shop, ebook, product)
+        f.CreateRealization(shop, ebook, priced)
 
         Dim status As IUMLEnumeration = Named(f.CreateEnumeration(shop), "Status")
         Named(f.CreateEnumerationLiteral(status), "NEW")
@@ -66,17 +75,15 @@ Public Module SampleModel
 
         Dim customer As IUMLClass = Named(f.CreateClass(shop), "Customer")
         Dim customerName As IUMLAttribute = AddAttribute(f, customer, "name", "String")
-        AddAttribute(f, customer, "vip", "Boolean", "false")
+        AddAttribute(f, customer, "vip", "boolean", "false")
         AddAttribute(f, customer, "nickname", Nothing)
 
         Dim order As IUMLClass = Named(f.CreateClass(shop), "Order")
-        Dim count As IUMLAttribute = AddAttribute(f, order, "count", "Integer", "1")
-        Dim orderStatus As IUMLAttribute = AddAttribute(f, order, "status", Nothing, "NEW")
+        Dim count As IUMLAttribute = AddAttribute(f, order, "count", "int", "1")
+        Dim orderStatus As IUMLAttribute = AddAttribute(f, order, "status", Nothing, "Status.NEW")
         orderStatus.Type_ = status
         AddAttribute(f, order, "notes", "String[*]")
         AddOperation(f, order, "total", "double", "discount:double")
-        AddOperation(f, order, "constructor", Nothing)
-        AddOperation(f, order, "destructor", Nothing)
 
         Dim session As IUMLClass = Named(f.CreateClass(shop), "Session")
         session.SetTaggedValueAsString("TorvoRix", "ClassTagSet", "Persistence", "TRANSITORY")
@@ -91,6 +98,29 @@ Public Module SampleModel
         Dim sessions As IUMLAssociation = Named(f.CreateAssociation(shop, customer, session), "sessions")
         Named(sessions.GetConnectionAt(0), "owner").Multiplicity = "1"
         Named(sessions.GetConnectionAt(1), "session").Multiplicity = "0..1"
+
+        ' SOLoist classes: the framework's types, a modelled constructor and destructor.
+        Dim billing As IUMLPackage = Named(f.CreatePackage(model), "billing")
+        Dim state As IUMLEnumeration = Named(f.CreateEnumeration(billing), "InvoiceState")
+        Named(f.CreateEnumerationLiteral(state), "OPEN")
+        Named(f.CreateEnumerationLiteral(state), "PAID")
+        Dim invoice As IUMLClass = Named(f.CreateClass(billing), "Invoice")
+        AddAttribute(f, invoice, "amount", "Real", "9.5")
+        AddAttribute(f, invoice, "paid", "Boolean", "false")
+        AddAttribute(f, invoice, "lines", "Integer", "1")
+        AddAttribute(f, invoice, "state", Nothing, "open").Type_ = state
+        AddAttribute(f, invoice, "note", "Text", "//none yet")
+        AddOperation(f, invoice, "constructor", Nothing, "amount:Real")
+        AddOperation(f, invoice, "destructor", Nothing)
+        Dim billed As IUMLAssociation = Named(f.CreateAssociation(billing, invoice, customer), "billed")
+        ' Navigable from the invoice only, so that the shop classes do not depend on billing.
+        Named(billed.GetConnectionAt(0), "invoices").Multiplicity = "*"
+        billed.GetConnectionAt(0).IsNavigable = False
+        Named(billed.GetConnectionAt(1), "customer").Multiplicity = "1"
+        Dim opened As IUMLAssociation = Named(f.CreateAssociation(billing, invoice, session), "opened")
+        Named(opened.GetConnectionAt(0), "invoice").Multiplicity = "0..1"
+        opened.GetConnectionAt(0).IsNavigable = False
+        Named(opened.GetConnectionAt(1), "session").Multiplicity = "1"
 
         Dim orders As IUMLPackage = Named(f.CreatePackage(model), "orders")
         orders.SetTaggedValueAsString("UMLStandard", "Default", "Implementation", IO.Path.Combine(codeGenerationPath, "orders") & IO.Path.DirectorySeparatorChar)

@@ -235,7 +235,7 @@ Public Class ObjectsTransformerVisitor
         sp.Persistence = TaggedValueFetcher.Persistence(el)
         If _packages.ContainsKey(guid) Then
             sp.Owner = _packages(guid)
-            sp.Path = IO.Path.Combine(sp.Owner.Path, sp.name)
+            sp.Path = IO.Path.Combine(sp.Owner.Path, sp.name).Replace(IO.Path.DirectorySeparatorChar, PluginConstants.FILE_NAME_SEPARATOR)
         End If
         sp.isFinal = el.IsLeaf
         sp.isAbstract = el.IsAbstract

@@ -306,12 +306,12 @@ Public Class TorvoRixAddInClass
 
         ' This runs even when the selection was rejected, using the path from an earlier
         ' generation.
-        If Not _javaDom Is Nothing AndAlso Not _javaDom.Path.Equals(String.Empty) Then
-            Dim path As String = _javaDom.Path
+        If Not _javaDom Is Nothing AndAlso Not _javaDom.CodeGenerationPath.Equals(String.Empty) Then
+            Dim path As String = _javaDom.CodeGenerationPath
             ' CreateDirectory creates any missing parent folders and does nothing if the folder
             ' already exists.
             System.IO.Directory.CreateDirectory(path.ToLower)
-            Dim preservedPath As String = System.IO.Path.Combine(_javaDom.Path, "preserved.log")
+            Dim preservedPath As String = System.IO.Path.Combine(_javaDom.CodeGenerationPath, "preserved.log")
             PreserveBin.log(preservedPath)
         End If
 

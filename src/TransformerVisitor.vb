@@ -474,9 +474,9 @@ Public Overrides Function visitAssociationClass(ByVal assocclaz As IUMLAssociati
         ' findMissingOwner depends on both lists staying in step.
         If (_packages.ContainsKey(ownerRGuid)) Then
             sp.Owner = _packages(ownerRGuid)
-            ' For example, an owner path "com\shop" and the name "Order" give "com\shop\Order" on
-            ' Windows.
-            sp.Path = System.IO.Path.Combine(sp.Owner.Path, sp.name)
+            ' For example, an owner path "com\shop" and the name "Order" give "com\shop\Order",
+            ' whatever the folder separator of the machine.
+            sp.Path = System.IO.Path.Combine(sp.Owner.Path, sp.name).Replace(System.IO.Path.DirectorySeparatorChar, PluginConstants.FILE_NAME_SEPARATOR)
         Else
             _missingOwners.Add(sp)
             _missingOwnerGUIDs.Add(ownerRGuid)
@@ -673,7 +673,7 @@ Public Overrides Function visitAssociationClass(ByVal assocclaz As IUMLAssociati
             ' classifier.
             If (_packages.ContainsKey(ownerGUID)) Then
                 classifier.Owner = _packages(ownerGUID)
-                classifier.Path = System.IO.Path.Combine(classifier.Owner.Path, classifier.name)
+                classifier.Path = System.IO.Path.Combine(classifier.Owner.Path, classifier.name).Replace(System.IO.Path.DirectorySeparatorChar, PluginConstants.FILE_NAME_SEPARATOR)
             Else
                 Logger.Warnings.Add("Cannot find owner for javaClassifier " & classifier.name)
             End If

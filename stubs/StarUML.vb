@@ -84,8 +84,9 @@ Public Interface IUMLNamespace
     Function GetOperationAt(ByVal index As Integer) As IUMLOperation
 End Interface
 
+''' <summary>A package is handed to the add-in as a classifier too, as the add-in takes it.</summary>
 Public Interface IUMLPackage
-    Inherits IUMLNamespace
+    Inherits IUMLClassifier
     Function GetOwnedElementCount() As Integer
     Function GetOwnedElementAt(ByVal index As Integer) As IUMLModelElement
 End Interface
@@ -572,7 +573,7 @@ Public MustInherit Class UMLNamespace
 End Class
 
 Public Class UMLPackage
-    Inherits UMLNamespace
+    Inherits UMLClassifier
     Implements IUMLPackage
 
     Public Function GetOwnedElementCount() As Integer Implements IUMLPackage.GetOwnedElementCount
