@@ -1090,6 +1090,12 @@ Public Class UMLFactory
         Return element
     End Function
 
+    ''' <summary>What a user's Delete does: the element leaves its owner.</summary>
+    Public Sub DeleteModel(ByVal element As IUMLModelElement)
+        Dim e As UMLModelElement = element
+        e._owner.Children.Remove(e)
+    End Sub
+
     Public Function CreateModel(ByVal name As String) As IUMLModel Implements IUMLFactory.CreateModel
         Dim model As UMLModel = Create(Of UMLModel)(Nothing)
         model.Name = name

@@ -25,6 +25,31 @@ Public Class Host
         Return element
     End Function
 
+    Public Shared Function AddAttribute(ByVal owner As IUMLClassifier, ByVal name As String, ByVal type As String, Optional ByVal initial As String = Nothing) As IUMLAttribute
+        Dim attr As IUMLAttribute = Named(Factory.CreateAttribute(owner), name)
+        attr.TypeExpression = type
+        attr.InitialValue = initial
+        Return attr
+    End Function
+
+    ''' <summary>Parameters are given as "name:type"; a return type adds a return parameter named result.</summary>
+    Public Shared Function AddOperation(ByVal owner As IUMLClassifier, ByVal name As String, ByVal returnType As String, ParamArray ByVal params As String()) As IUMLOperation
+        Dim oper As IUMLOperation = Named(Factory.CreateOperation(owner), name)
+        For Each param As String In params
+            Named(Factory.CreateParameter(oper), param.Split(":"c)(0)).TypeExpression = param.Split(":"c)(1)
+        Next
+        If returnType IsNot Nothing Then
+            Dim ret As IUMLParameter = Named(Factory.CreateParameter(oper), "result")
+            ret.DirectionKind = UMLParameterDirectionKind.pdkReturn
+            ret.TypeExpression = returnType
+        End If
+        Return oper
+    End Function
+
+    Public Shared Function CodePath(ByVal model As IUMLModel) As String
+        Return model.GetTaggedValueAsString("TorvoRix", "DomainTagSet", "CodeGenerationPath")
+    End Function
+
     ''' <summary>
     ''' Runs the action with the element selected (none when Nothing). Each dialog is answered with
     ''' the given result, which closes it; the result is the text of each dialog in turn.
