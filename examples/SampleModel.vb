@@ -77,6 +77,8 @@ Public Module SampleModel
         Dim customerName As IUMLAttribute = AddAttribute(f, customer, "name", "String")
         AddAttribute(f, customer, "vip", "boolean", "false")
         AddAttribute(f, customer, "nickname", Nothing)
+        ' Takes the name that auto naming would give the end towards Order, which it then reports.
+        AddAttribute(f, customer, "order", "int")
 
         Dim order As IUMLClass = Named(f.CreateClass(shop), "Order")
         Dim count As IUMLAttribute = AddAttribute(f, order, "count", "int", "1")

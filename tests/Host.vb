@@ -46,6 +46,17 @@ Public Class Host
         Return oper
     End Function
 
+    ''' <summary>Runs the action with an option set as the host's options dialog sets it; the earlier value comes back afterwards.</summary>
+    Public Shared Function RunWithOption(ByVal key As String, ByVal value As Object, ByVal action As TorvoRixAddinMenuActionsEnum, ByVal selected As IUMLModelElement) As List(Of String)
+        Dim before As Object = App.GetOptionValue("PRINEVIKJavaPlug-In", key)
+        App.SetOptionValue("PRINEVIKJavaPlug-In", key, value)
+        Try
+            Return Run(action, selected)
+        Finally
+            App.SetOptionValue("PRINEVIKJavaPlug-In", key, before)
+        End Try
+    End Function
+
     Public Shared Function CodePath(ByVal model As IUMLModel) As String
         Return model.GetTaggedValueAsString("TorvoRix", "DomainTagSet", "CodeGenerationPath")
     End Function
