@@ -4,13 +4,14 @@ Imports StarUML
 ''' Does StarUML's part for one menu action: records the install, builds the sample model, selects an
 ''' element, runs the action through the add-in, then prints the model and the project that the host
 ''' was asked to open.
-''' Usage: Example.exe ACTION [ELEMENT] [CODE-GENERATION-FOLDER]
+''' Usage: Example.exe ACTION [ELEMENT] [CODE-GENERATION-FOLDER] [TagSet.Tag=value ...]
+''' Each TagSet.Tag=value sets a TorvoRix tagged value on the model, as a user does in StarUML.
 ''' </summary>
 Module Program
 
     Function Main(ByVal args As String()) As Integer
         If args.Length < 1 Then
-            Console.WriteLine("Usage: Example.exe ACTION [ELEMENT] [CODE-GENERATION-FOLDER]")
+            Console.WriteLine("Usage: Example.exe ACTION [ELEMENT] [CODE-GENERATION-FOLDER] [TagSet.Tag=value ...]")
             Console.WriteLine("ACTION: " & String.Join(", ", [Enum].GetNames(GetType(BelraNia.TorvoRixAddinMenuActionsEnum))))
             Return 2
         End If
@@ -19,6 +20,10 @@ Module Program
 
         Dim app As New StarUMLApplication
         Dim model As IUMLModel = SampleModel.Build(app.UMLFactory, outDir)
+        For Each tag As String In args.Skip(3)
+            Dim parts As String() = tag.Split(New Char() {"."c, "="c}, 3)
+            model.SetTaggedValueAsString("TorvoRix", parts(0), parts(1), parts(2))
+        Next
         app.SelectionManager.DeselectAll()
         If args.Length > 1 Then
             Dim element As IUMLModelElement = SampleModel.Find(model, args(1))

@@ -411,9 +411,10 @@ Public Overrides Function visitAssociationClass(ByVal assocclaz As IUMLAssociati
     End Function
 
     Private Function GetJavaClassifierAca(ByRef clz As IUMLClassifier) As JavaClassifier
-        ' Always builds a new javaClass, even for an interface or enumeration. The result is a
-        ' detached copy, not the indexed element.
+        ' Builds a new javaEnumeration for an enumeration and a javaClass for any other
+        ' classifier, an interface too. The result is a detached copy, not the indexed element.
         Dim classifier As JavaClassifier = New javaClass
+        If TypeOf clz Is IUMLEnumeration Then classifier = New javaEnumeration
         setBasicFields(classifier, clz)
         setClassifierFields(classifier, clz)
         classifier.Path += ".java"
