@@ -39,8 +39,7 @@ Public Module SampleModel
 
     ''' <summary>
     ''' Package shop holds plain Java classes, interfaces, an enumeration and associations; package
-    ''' billing holds SOLoist classes; package orders holds objects of the shop classes, their slots,
-    ''' links and a dependency.
+    ''' billing holds SOLoist classes and objects of them.
     ''' </summary>
     Public Function Build(ByVal f As IUMLFactory, ByVal codeGenerationPath As String) As IUMLModel
         Dim model As IUMLModel = f.CreateModel("Model")
@@ -57,7 +56,7 @@ Public Module SampleModel
         AddOperation(f, product, "describe", "String", "verbose:boolean").IsAbstract = True
 
         Dim book As IUMLClass = Named(f.CreateClass(shop), "Book")
-        Dim isbn As IUMLAttribute = AddAttribute(f, book, "isbn", "String")
+        AddAttribute(f, book, "isbn", "String")
         AddOperation(f, book, "describe", "String", "verbose:boolean")
         AddOperation(f, book, "price", "double")
         f.CreateGeneralization(shop, book, product)
@@ -74,14 +73,14 @@ Public Module SampleModel
         Named(f.CreateEnumerationLiteral(status), "PAID")
 
         Dim customer As IUMLClass = Named(f.CreateClass(shop), "Customer")
-        Dim customerName As IUMLAttribute = AddAttribute(f, customer, "name", "String")
+        AddAttribute(f, customer, "name", "String")
         AddAttribute(f, customer, "vip", "boolean", "false")
         AddAttribute(f, customer, "nickname", Nothing)
         ' Takes the name that auto naming would give the end towards Order, which it then reports.
         AddAttribute(f, customer, "order", "int")
 
         Dim order As IUMLClass = Named(f.CreateClass(shop), "Order")
-        Dim count As IUMLAttribute = AddAttribute(f, order, "count", "int", "1")
+        AddAttribute(f, order, "count", "int", "1")
         Dim orderStatus As IUMLAttribute = AddAttribute(f, order, "status", Nothing, "Status.NEW")
         orderStatus.Type_ = status
         AddAttribute(f, order, "notes", "String[*]")
@@ -101,21 +100,33 @@ Public Module SampleModel
         Named(sessions.GetConnectionAt(0), "owner").Multiplicity = "1"
         Named(sessions.GetConnectionAt(1), "session").Multiplicity = "0..1"
 
-        ' SOLoist classes: the framework's types, a modelled constructor and destructor.
+        ' SOLoist classes: the framework's types, a modelled constructor and destructor; objects of
+        ' them, with slots, links, a nested object and a dependency, for the object structure code.
         Dim billing As IUMLPackage = Named(f.CreatePackage(model), "billing")
+        billing.SetTaggedValueAsString("UMLStandard", "Default", "Implementation", codeGenerationPath & IO.Path.DirectorySeparatorChar)
+        Dim real As IUMLClassifier = Named(f.CreateDataType(billing), "Real")
+        Dim text As IUMLClassifier = Named(f.CreateDataType(billing), "Text")
         Dim state As IUMLEnumeration = Named(f.CreateEnumeration(billing), "InvoiceState")
         Named(f.CreateEnumerationLiteral(state), "OPEN")
         Named(f.CreateEnumerationLiteral(state), "PAID")
         Dim invoice As IUMLClass = Named(f.CreateClass(billing), "Invoice")
-        AddAttribute(f, invoice, "amount", "Real", "9.5")
+        Dim amount As IUMLAttribute = AddAttribute(f, invoice, "amount", Nothing, "9.5")
+        amount.Type_ = real
         AddAttribute(f, invoice, "paid", "Boolean", "false")
         AddAttribute(f, invoice, "lines", "Integer", "1")
-        AddAttribute(f, invoice, "state", Nothing, "open").Type_ = state
-        AddAttribute(f, invoice, "note", "Text", "//none yet")
+        Dim invoiceState As IUMLAttribute = AddAttribute(f, invoice, "state", Nothing, "open")
+        invoiceState.Type_ = state
+        AddAttribute(f, invoice, "note", Nothing, "//none yet").Type_ = text
         AddOperation(f, invoice, "constructor", Nothing, "amount:Real")
         AddOperation(f, invoice, "destructor", Nothing)
-        Dim billed As IUMLAssociation = Named(f.CreateAssociation(billing, invoice, customer), "billed")
+        Dim payment As IUMLClass = Named(f.CreateClass(billing), "Payment")
+        Dim paid As IUMLAttribute = AddAttribute(f, payment, "amount", Nothing)
+        paid.Type_ = real
+        Dim settles As IUMLAssociation = Named(f.CreateAssociation(billing, invoice, payment), "settles")
+        Named(settles.GetConnectionAt(0), "invoice").Multiplicity = "1"
+        Named(settles.GetConnectionAt(1), "payments").Multiplicity = "*"
         ' Navigable from the invoice only, so that the shop classes do not depend on billing.
+        Dim billed As IUMLAssociation = Named(f.CreateAssociation(billing, invoice, customer), "billed")
         Named(billed.GetConnectionAt(0), "invoices").Multiplicity = "*"
         billed.GetConnectionAt(0).IsNavigable = False
         Named(billed.GetConnectionAt(1), "customer").Multiplicity = "1"
@@ -124,21 +135,19 @@ Public Module SampleModel
         opened.GetConnectionAt(0).IsNavigable = False
         Named(opened.GetConnectionAt(1), "session").Multiplicity = "1"
 
-        Dim orders As IUMLPackage = Named(f.CreatePackage(model), "orders")
-        orders.SetTaggedValueAsString("UMLStandard", "Default", "Implementation", IO.Path.Combine(codeGenerationPath, "orders") & IO.Path.DirectorySeparatorChar)
-        Dim order1 As IUMLObject = Named(f.CreateObject(orders, order), "order1")
-        order1.StereotypeName = "return"
-        AddSlot(f, order1, count, "2")
-        AddSlot(f, order1, orderStatus, "PAID")
-        Dim ann As IUMLObject = Named(f.CreateObject(orders, customer), "ann")
-        AddSlot(f, ann, customerName, """Ann""")
-        Dim book1 As IUMLObject = Named(f.CreateObject(order1, book), "book1")
-        AddSlot(f, book1, isbn, """978-0""")
-        f.CreateLink(orders, order1, ann)
-        Dim line As IUMLLink = f.CreateLink(order1, order1, book1)
-        Named(line.GetConnectionAt(0), "order")
-        Named(line.GetConnectionAt(1), "books")
-        Named(f.CreateDependency(orders, ann, order1), "placed/pay/amount")
+        Dim invoice1 As IUMLObject = Named(f.CreateObject(billing, invoice), "invoice1")
+        invoice1.StereotypeName = "return"
+        AddSlot(f, invoice1, amount, "19.5")
+        AddSlot(f, invoice1, invoiceState, "PAID")
+        Dim payment1 As IUMLObject = Named(f.CreateObject(billing, payment), "payment1")
+        AddSlot(f, payment1, paid, "10")
+        f.CreateLink(billing, invoice1, payment1)
+        Dim payment2 As IUMLObject = Named(f.CreateObject(invoice1, payment), "payment2")
+        AddSlot(f, payment2, paid, "9.5")
+        Dim part As IUMLLink = f.CreateLink(invoice1, invoice1, payment2)
+        Named(part.GetConnectionAt(0), "invoice")
+        Named(part.GetConnectionAt(1), "payments")
+        Named(f.CreateDependency(billing, payment1, invoice1), "paid/settle/amount")
         Return model
     End Function
 

@@ -153,8 +153,8 @@ Public Class ObjectsCodeGenerator
         mainMethod.IsStatic = True
         mainMethod.guid = New System.Guid
         mainMethod.name = "main"
-        mainMethod.HasBody = False
-        main_body = "      new " & initalizerClass.name & "().init()"
+        mainMethod.HasBody = True
+        main_body = "      new " & initalizerClass.name & "().init();"
         bodies.Add(main_body)
         param = New javaParameter
         param.name = "args"
@@ -243,6 +243,7 @@ Public Class ObjectsCodeGenerator
             If body IsNot Nothing Then
                 methodFromTemplate = New CodeTemplate("jMethodWithBody")
                 methodFromTemplate.add("$MethodBody$", body)
+                methodFromTemplate.add("$ReturnStatement$", String.Empty)
             Else
                 methodFromTemplate = New CodeTemplate("jMethod")
             End If

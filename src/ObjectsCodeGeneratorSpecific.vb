@@ -96,8 +96,8 @@ Public Class ObjectsCodeGeneratorSpecific
         mainMethod.IsStatic = True
         mainMethod.guid = New System.Guid
         mainMethod.name = "main"
-        mainMethod.HasBody = False
-        main_body = "      new " & initalizerClass.name & "().init()"
+        mainMethod.HasBody = True
+        main_body = "      new " & initalizerClass.name & "().init();"
         bodies.Add(main_body)
         Dim param As New javaParameter
         param.name = "args"

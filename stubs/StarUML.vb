@@ -256,6 +256,7 @@ Public Interface IUMLFactory
     Function CreateEnumeration(ByVal owner As IUMLPackage) As IUMLEnumeration
     Function CreateException(ByVal owner As IUMLPackage) As IUMLException
     Function CreateSignal(ByVal owner As IUMLPackage) As IUMLSignal
+    Function CreateDataType(ByVal owner As IUMLPackage) As IUMLClassifier
     Function CreateEnumerationLiteral(ByVal owner As IUMLEnumeration) As IUMLEnumerationLiteral
     Function CreateAttribute(ByVal owner As IUMLClassifier) As IUMLAttribute
     Function CreateOperation(ByVal owner As IUMLClassifier) As IUMLOperation
@@ -684,6 +685,11 @@ End Class
 Public Class UMLException
     Inherits UMLSignal
     Implements IUMLException
+End Class
+
+''' <summary>A type such as Integer or Text that an attribute's Type_ can name.</summary>
+Public Class UMLDataType
+    Inherits UMLClassifier
 End Class
 
 Public Class UMLEnumeration
@@ -1124,6 +1130,10 @@ Public Class UMLFactory
 
     Public Function CreateSignal(ByVal owner As IUMLPackage) As IUMLSignal Implements IUMLFactory.CreateSignal
         Return Create(Of UMLSignal)(owner)
+    End Function
+
+    Public Function CreateDataType(ByVal owner As IUMLPackage) As IUMLClassifier Implements IUMLFactory.CreateDataType
+        Return Create(Of UMLDataType)(owner)
     End Function
 
     Public Function CreateEnumerationLiteral(ByVal owner As IUMLEnumeration) As IUMLEnumerationLiteral Implements IUMLFactory.CreateEnumerationLiteral
