@@ -81,8 +81,7 @@ Public Module SampleModel
 
         Dim order As IUMLClass = Named(f.CreateClass(shop), "Order")
         AddAttribute(f, order, "count", "int", "1")
-        Dim orderStatus As IUMLAttribute = AddAttribute(f, order, "status", Nothing, "Status.NEW")
-        orderStatus.Type_ = status
+        AddAttribute(f, order, "status", "Status", "Status.NEW")
         AddAttribute(f, order, "notes", "String[*]")
         AddOperation(f, order, "total", "double", "discount:double")
 
