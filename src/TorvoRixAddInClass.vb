@@ -310,7 +310,7 @@ Public Class TorvoRixAddInClass
             Dim path As String = _javaDom.CodeGenerationPath
             ' CreateDirectory creates any missing parent folders and does nothing if the folder
             ' already exists.
-            System.IO.Directory.CreateDirectory(path.ToLower)
+            System.IO.Directory.CreateDirectory(path)
             Dim preservedPath As String = System.IO.Path.Combine(_javaDom.CodeGenerationPath, "preserved.log")
             PreserveBin.log(preservedPath)
         End If
