@@ -416,8 +416,6 @@ Public MustInherit Class UMLModelElement
     Private ReadOnly _guid As String = Convert.ToBase64String(Guid.NewGuid().ToByteArray())
     Private ReadOnly _tags As New Dictionary(Of String, String)
     Private _name, _stereotype, _documentation As String
-    Private _visibility As UMLVisibilityKind
-    Private _abstract, _leaf As Boolean
     Friend _owner As UMLModelElement
     Friend ReadOnly Children As New List(Of UMLModelElement)
 
@@ -482,13 +480,6 @@ Public MustInherit Class UMLModelElement
     End Property
 
     Public Property Visibility As UMLVisibilityKind Implements IUMLModelElement.Visibility
-        Get
-            Return _visibility
-        End Get
-        Set(ByVal value As UMLVisibilityKind)
-            _visibility = value
-        End Set
-    End Property
 
     Public Property Documentation As String Implements IUMLModelElement.Documentation
         Get
@@ -500,22 +491,8 @@ Public MustInherit Class UMLModelElement
     End Property
 
     Public Property IsAbstract As Boolean Implements IUMLModelElement.IsAbstract
-        Get
-            Return _abstract
-        End Get
-        Set(ByVal value As Boolean)
-            _abstract = value
-        End Set
-    End Property
 
     Public Property IsLeaf As Boolean Implements IUMLModelElement.IsLeaf
-        Get
-            Return _leaf
-        End Get
-        Set(ByVal value As Boolean)
-            _leaf = value
-        End Set
-    End Property
 
     Public Function GetStereotype() As IStereotype Implements IUMLModelElement.GetStereotype
         If String.IsNullOrEmpty(_stereotype) Then Return Nothing
@@ -714,9 +691,6 @@ Public Class UMLAttribute
     Inherits UMLModelElement
     Implements IUMLAttribute
     Private _typeExpression, _initialValue, _multiplicity As String
-    Private _type As IUMLClassifier
-    Private _scope As UMLScopeKind
-    Private _changeability As UMLChangeableKind
 
     Public ReadOnly Property Owner As IUMLClassifier Implements IUMLAttribute.Owner
         Get
@@ -734,13 +708,6 @@ Public Class UMLAttribute
     End Property
 
     Public Property Type_ As IUMLClassifier Implements IUMLAttribute.Type_
-        Get
-            Return _type
-        End Get
-        Set(ByVal value As IUMLClassifier)
-            _type = value
-        End Set
-    End Property
 
     Public Property InitialValue As String Implements IUMLAttribute.InitialValue
         Get
@@ -761,29 +728,13 @@ Public Class UMLAttribute
     End Property
 
     Public Property OwnerScope As UMLScopeKind Implements IUMLAttribute.OwnerScope
-        Get
-            Return _scope
-        End Get
-        Set(ByVal value As UMLScopeKind)
-            _scope = value
-        End Set
-    End Property
 
     Public Property Changeability As UMLChangeableKind Implements IUMLAttribute.Changeability
-        Get
-            Return _changeability
-        End Get
-        Set(ByVal value As UMLChangeableKind)
-            _changeability = value
-        End Set
-    End Property
 End Class
 
 Public Class UMLOperation
     Inherits UMLModelElement
     Implements IUMLOperation
-    Private _scope As UMLScopeKind
-    Private _concurrency As UMLCallConcurrencyKind
     Private ReadOnly _raisedSignals As New List(Of IUMLSignal)
 
     Public ReadOnly Property Owner As IUMLClassifier Implements IUMLOperation.Owner
@@ -793,22 +744,8 @@ Public Class UMLOperation
     End Property
 
     Public Property OwnerScope As UMLScopeKind Implements IUMLOperation.OwnerScope
-        Get
-            Return _scope
-        End Get
-        Set(ByVal value As UMLScopeKind)
-            _scope = value
-        End Set
-    End Property
 
     Public Property Concurrency As UMLCallConcurrencyKind Implements IUMLOperation.Concurrency
-        Get
-            Return _concurrency
-        End Get
-        Set(ByVal value As UMLCallConcurrencyKind)
-            _concurrency = value
-        End Set
-    End Property
 
     Public Function GetParameterCount() As Integer Implements IUMLOperation.GetParameterCount
         Return ChildrenOf(Of UMLParameter).Count
@@ -835,8 +772,6 @@ Public Class UMLParameter
     Inherits UMLModelElement
     Implements IUMLParameter
     Private _typeExpression, _defaultValue As String
-    Private _type As IUMLClassifier
-    Private _direction As UMLParameterDirectionKind
 
     Public Property TypeExpression As String Implements IUMLParameter.TypeExpression
         Get
@@ -848,13 +783,6 @@ Public Class UMLParameter
     End Property
 
     Public Property Type_ As IUMLClassifier Implements IUMLParameter.Type_
-        Get
-            Return _type
-        End Get
-        Set(ByVal value As IUMLClassifier)
-            _type = value
-        End Set
-    End Property
 
     Public Property DefaultValue As String Implements IUMLParameter.DefaultValue
         Get
@@ -866,13 +794,6 @@ Public Class UMLParameter
     End Property
 
     Public Property DirectionKind As UMLParameterDirectionKind Implements IUMLParameter.DirectionKind
-        Get
-            Return _direction
-        End Get
-        Set(ByVal value As UMLParameterDirectionKind)
-            _direction = value
-        End Set
-    End Property
 End Class
 
 Public Class UMLAssociation
@@ -896,8 +817,6 @@ Public Class UMLAssociationEnd
     Implements IUMLAssociationEnd
     Friend _participant As UMLClassifier
     Private _multiplicity As String
-    Private _navigable As Boolean = True
-    Private _ordering As UMLOrderingKind
 
     Public ReadOnly Property Participant As IUMLClassifier Implements IUMLAssociationEnd.Participant
         Get
@@ -914,23 +833,9 @@ Public Class UMLAssociationEnd
         End Set
     End Property
 
-    Public Property IsNavigable As Boolean Implements IUMLAssociationEnd.IsNavigable
-        Get
-            Return _navigable
-        End Get
-        Set(ByVal value As Boolean)
-            _navigable = value
-        End Set
-    End Property
+    Public Property IsNavigable As Boolean = True Implements IUMLAssociationEnd.IsNavigable
 
     Public Property Ordering As UMLOrderingKind Implements IUMLAssociationEnd.Ordering
-        Get
-            Return _ordering
-        End Get
-        Set(ByVal value As UMLOrderingKind)
-            _ordering = value
-        End Set
-    End Property
 
     Public Function GetOtherSide() As IUMLAssociationEnd Implements IUMLAssociationEnd.GetOtherSide
         Return _owner.ChildrenOf(Of UMLAssociationEnd).First(Function(e) e IsNot Me)
@@ -981,16 +886,8 @@ End Class
 Public MustInherit Class UMLInstance
     Inherits UMLModelElement
     Implements IUMLInstance
-    Private _classifier As IUMLClassifier
 
     Public Property Classifier As IUMLClassifier Implements IUMLInstance.Classifier
-        Get
-            Return _classifier
-        End Get
-        Set(ByVal value As IUMLClassifier)
-            _classifier = value
-        End Set
-    End Property
 End Class
 
 Public Class UMLObject
