@@ -15,9 +15,19 @@ Partial Public Class SOLoistClassesTable
     Public Shared SOLOIST_CREATE_INSTANCE_REQUEST_CLASS_PATH As String = TaggedValueFetcher.SOLoistCreateInstanceRequestImplementation
     Public Shared ACTION_EXECUTION_FAILED_EXCEPTION_CLASS_PATH As String = TaggedValueFetcher.ActionExecutionFailedException
 
+    ''' <summary>
+    ''' Every generated attribute field is declared as IAttributeValue&lt;T&gt;.
+    ''' </summary>
     Public Shared I_ATTRIBUTE_VALUE_CLASS_NAME As String = "IAttributeValue"
+    ''' <summary>
+    ''' Parameter type of the generated protected (req) constructor. makeConstructorBody also writes
+    ''' this class name as a literal.
+    ''' </summary>
     Public Shared SOLOIST_CREATE_INSTANCE_REQUEST_CLASS_NAME As String = "SOLoistCreateInstanceRequest"
     Public Shared SOLOIST_TEXT_CLASS_PATH As String = "rs.prinevik.soloist.server.builtindomains.builtindatatypes.Text"
+    ''' <summary>
+    ''' Parameter type of the generated protected load constructor (objID).
+    ''' </summary>
     Public Shared IOBJECT_ID_CLASS_NAME As String = "IObjectID"
     Public Shared IOBJECT_ID_CLASS_PATH As String = "rs.prinevik.soloist.server.uml.concepts.runtime.IObjectID"
     Public Shared SOLOIST_ENUMERATION_INSTANCE_CLASS_NAME As String = "rs.prinevik.soloist.server.builtindomains.builtindatatypes.InstanceOfEnumeration"

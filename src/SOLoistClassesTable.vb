@@ -8,10 +8,6 @@ Partial Public Class SOLoistClassesTable
     Public Const SOLOIST_OBJECT_ID_CLASS_NAME  As String = "SOLoistObjectID" 
     Public Const SOLOIST_OBJECT_ID_CLASS_PATH  As String = "rs.prinevik.soloist.datamanagers.SOLoistObjectID" 
 
-    ''' <summary>
-    ''' Parameter type of the generated protected load constructor (objID).
-    ''' </summary>
-
     Public Const IOBJECT_CLASS_NAME As String = "IObject"
     Public Const IOBJECT_CLASS_PATH As String = "rs.prinevik.soloist.datamanagers.IObject"
 
@@ -65,11 +61,6 @@ Partial Public Class SOLoistClassesTable
     ''' </summary>
     Public Const SOLOIST_ENUMERATION_INSTANCE_CLASS_PATH  As String = "rs.prinevik.soloist.datamanagers.SOLoistEnumerationInstance" 
 
-    ''' <summary>
-    ''' Parameter type of the generated protected (req) constructor. makeConstructorBody also writes
-    ''' this class name as a literal.
-    ''' </summary>
-
     Public Const SOLOIST_REQUEST_CLASS_NAME As String = "SOLoistRequest"
     Public Const SOLOIST_REQUEST_CLASS_PATH As String = "rs.prinevik.soloist.sessionadapters.requests.SOLoistRequest"
 
@@ -105,10 +96,6 @@ Partial Public Class SOLoistClassesTable
 
     Public Const SOLOIST_CURRENCY_CLASS_NAME  As String = "SOLoistCurrency" 
     Public Const SOLOIST_CURRENCY_CLASS_PATH  As String = "rs.prinevik.soloist.datamanagers.SOLoistCurrency" 
-
-    ''' <summary>
-    ''' Every generated attribute field is declared as IAttributeValue&lt;T&gt;.
-    ''' </summary>
 
     ''' <summary>
     ''' Field initializers write "SOLoistAttributeValue" as a literal, and fillConstructors imports
