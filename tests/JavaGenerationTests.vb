@@ -100,7 +100,7 @@ Public Class JavaGenerationTests
     End Sub
 
     <Fact>
-    Public Sub GenerateJavaNeedsTheModelsCodeGenerationPath()
+    Public Sub GenerateJavaNeedsTheTorvoRixProfileAndTheModelsCodeGenerationPath()
         Dim model As IUMLModel = Host.NewModel()
         model.SetTaggedValueAsString("TorvoRix", "DomainTagSet", "CodeGenerationPath", "")
         Host.Named(Host.Factory.CreateClass(model), "Lonely")
@@ -109,6 +109,10 @@ Public Class JavaGenerationTests
 
         Assert.Single(shown)
         Assert.StartsWith("You must specify output directory", shown(0))
+
+        Dim withoutProfile As IUMLModel = Host.Factory.CreateModel("Plain")
+        Assert.Equal({"Error: Tagged value [CodeGenerationPath] not found" & vbCrLf & "Import TorvoRix profile (Ctrl-F8)"},
+                     Host.Run(TorvoRixAddinMenuActionsEnum.mnuGenerateJava, withoutProfile))
     End Sub
 
     <Fact>
