@@ -311,7 +311,7 @@ Public Class JavaVisitor : Inherits StarUMLVisitor
         Return True
     End Function
 
-    Private Shared Function commaCheck(ByVal assocEnd As IUMLAssociation) As Boolean
+    Private Shared Function commaCheck(ByVal assocEnd As IUMLAssociationEnd) As Boolean
         If (InStr(assocEnd.Name, ",") <> 0) Then
             commaWrite(assocEnd)
             Return False
@@ -374,10 +374,9 @@ Public Class JavaVisitor : Inherits StarUMLVisitor
             ' Type names must match exactly and case-sensitively; "Int" or "java.lang.String" are
             ' not checked at all.
             If (attr.TypeExpression.Equals("int")) Then
-                ' A value like "3.5" raises FormatException and is reported. A value outside the
-                ' Int32 range, such as 3000000000, raises OverflowException, which the handler
-                ' below does not catch, so it leaves this method. Parsing follows the current
-                ' culture.
+                ' A value like "3.5" raises FormatException and a value outside the Int32 range,
+                ' such as 3000000000, raises OverflowException; both are reported. Parsing follows
+                ' the current culture.
                 Integer.Parse(attr.InitialValue)
             Else
                 If (attr.TypeExpression.Equals("double")) Then
@@ -397,6 +396,8 @@ Public Class JavaVisitor : Inherits StarUMLVisitor
                 End If
             End If
         Catch ex As FormatException
+            initialValueAttrWrite(attr)
+        Catch ex As OverflowException
             initialValueAttrWrite(attr)
         End Try
     End Sub
@@ -436,13 +437,13 @@ Public Class JavaVisitor : Inherits StarUMLVisitor
     ''' </summary>
     ''' <param name="attr">attribute</param>
     Private Shared Sub booleanParse(ByVal attr As IUMLAttribute)
-        ' The match ignores case and writes the value back to the model, for example "TRUE"
-        ' becomes "True". Anything else, such as "yes", throws FormatException.
+        ' The match ignores case and writes the Java literal back to the model, for example "TRUE"
+        ' becomes "true". Anything else, such as "yes", throws FormatException.
         If (attr.InitialValue.ToLower().Equals("true")) Then
-            attr.InitialValue = "True"
+            attr.InitialValue = "true"
         Else
             If (attr.InitialValue.ToLower().Equals("false")) Then
-                attr.InitialValue = "False"
+                attr.InitialValue = "false"
             Else
                 Throw New FormatException
             End If

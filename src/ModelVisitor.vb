@@ -234,8 +234,8 @@ Public Class ModelVisitor
     'ATTR_TYPE check, governed by ATTR_TYPE error category
     Private Shared Function isCorrectBrackets(ByVal type As String) As Boolean
         ' Nothing is invalid, and a type without "[]" is valid. After the first "[]" only further
-        ' "[]" pairs may follow: "int[][]" passes, "int[]x" fails. Text before the first "[]" is
-        ' not checked here.
+        ' "[]" pairs may follow: "int[][]" passes, "int[]x" and "int[]x[]" fail. Text before the
+        ' first "[]" is not checked here.
         Dim br As String = "[]"
         Dim index As Integer
         If type Is Nothing Then Return False
@@ -244,7 +244,7 @@ Public Class ModelVisitor
         type = type.Substring(index + 2)
         While type.Length >= 2
             index = type.IndexOf(br)
-            If index >= 0 Then
+            If index = 0 Then
                 type = type.Substring(index + 2)
             Else : Return False
             End If
@@ -578,8 +578,8 @@ Public Class ModelVisitor
                 End While
                 Dim equal As Boolean = equalParam(firstParam, secondParam)
                 If Not equal Then Return False
+                index = index + 1
             End If
-            index = index + 1
         Next
         Return True
     End Function

@@ -48,6 +48,10 @@ Public Class ModelCheckTests
         Host.AddOperation(c, "C", "int")
         Dim twice As IUMLOperation = Host.AddOperation(c, "twice", "int", "x:")
         Host.Named(f.CreateParameter(twice), "again").DirectionKind = UMLParameterDirectionKind.pdkReturn
+        Host.Named(f.CreateParameter(Host.AddOperation(c, "fit", "int", "a:int")), "b").TypeExpression = "String"
+        Dim refit As IUMLOperation = Host.AddOperation(c, "fit", "int")
+        Host.Named(f.CreateParameter(refit), "a").TypeExpression = "int"
+        Host.Named(f.CreateParameter(refit), "b").TypeExpression = "String"
         Dim assoc As IUMLAssociation = Host.Named(f.CreateAssociation(pack, a, b), "ab")
         Host.Named(assoc.GetConnectionAt(0), "a").Multiplicity = "7"
         Host.Named(assoc.GetConnectionAt(1), "b")
@@ -59,6 +63,7 @@ Public Class ModelCheckTests
         Assert.Contains("The attribute ::Model::app::C::label must contain Java type or enumeration or class name", shown)
         Assert.Contains("Constructor ::Model::app::C::C can not contain return parameter", shown)
         Assert.Contains("Multiple return parameters in ::Model::app::C::twice", shown)
+        Assert.Contains("Duplicate UMLOperation: ::Model::app::C::fit", shown)
         Assert.Contains("Parameter ::Model::app::C::twice::x  must have associated type", shown)
         Assert.Contains("Improper multiplicity in a in class ::Model::app::B", shown)
         Assert.Contains("Multiplicity not set in UMLAssociationEnd: b in class ::Model::app::A", shown)
@@ -73,6 +78,8 @@ Public Class ModelCheckTests
         Host.AddAttribute(shape, "x,y", "int")
         Host.AddAttribute(shape, "corners", "int", "four")
         Host.AddAttribute(shape, "title", "String", """square""")
+        Dim closed As IUMLAttribute = Host.AddAttribute(shape, "closed", "boolean", "FALSE")
+        Host.AddAttribute(shape, "sides", "int", "3000000000")
         Dim area As IUMLOperation = Host.AddOperation(shape, "area", "double")
         area.IsAbstract = True
         area.OwnerScope = UMLScopeKind.skClassifier
@@ -85,6 +92,8 @@ Public Class ModelCheckTests
         Assert.Contains("Space is not allowed in ::Model::app::Shape::side length", shown)
         Assert.Contains("Comma is not allowed in ::Model::app::Shape::x,y", shown)
         Assert.Contains("Default value of ::Model::app::Shape::corners is not int", shown)
+        Assert.Contains("Default value of ::Model::app::Shape::sides is not int", shown)
+        Assert.Equal("false", closed.InitialValue)
         Assert.Contains("String in default value of ::Model::app::Shape::title must not be enclosed by quotation marks", shown)
         Assert.Contains("Abstract operation area in non-abstract class ::Model::app::Shape", shown)
         Assert.Contains("Operation ::Model::app::Shape::area can not be abstract and static at same time", shown)
