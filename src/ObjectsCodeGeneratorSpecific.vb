@@ -94,7 +94,7 @@ Public Class ObjectsCodeGeneratorSpecific
         mainMethod = New javaOperation
         mainMethod.Visibility = PluginConstants.VISIBILITY_PUBLIC
         mainMethod.IsStatic = True
-        mainMethod.guid = New System.Guid
+        mainMethod.guid = New System.Guid("00000000-0000-0000-0000-000000000001")
         mainMethod.name = "main"
         mainMethod.HasBody = True
         main_body = "      new " & initalizerClass.name & "().init();"

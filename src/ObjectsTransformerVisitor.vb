@@ -401,16 +401,18 @@ Public Class ObjectsTransformerVisitor
             party2.Unique = TaggedValueFetcher.End2Unique(assoc)
             party1.CustomCollectionName = TaggedValueFetcher.End1CollectionName(assoc)
             party2.CustomCollectionName = TaggedValueFetcher.End2CollectionName(assoc)
-            spclz1 = _interfaces(base64toRegistryGuid(end1.Participant.GetGuid))
-            spclz2 = _interfaces(base64toRegistryGuid(end2.Participant.GetGuid))
+            ' A participant that is not a class or an interface, such as an enumeration, gives Nothing.
+            _interfaces.TryGetValue(base64toRegistryGuid(end1.Participant.GetGuid), spclz1)
+            _interfaces.TryGetValue(base64toRegistryGuid(end2.Participant.GetGuid), spclz2)
             party1.ReferedClassObject = spclz1
             party2.ReferedClassObject = spclz2
             ' An end is stored on the opposite participant. party1 points at participant 1, so
-            ' when end1 is navigable participant 2 gains a reference to participant 1.
-            If (spclz1 IsNot Nothing) And end1.IsNavigable Then
+            ' when end1 is navigable participant 2 gains a reference to participant 1. An end is
+            ' kept only when both participants are known.
+            If (spclz1 IsNot Nothing) AndAlso (spclz2 IsNot Nothing) AndAlso end1.IsNavigable Then
                 spclz2.addAssocEnd(party1)
             End If
-            If (spclz2 IsNot Nothing) And end2.IsNavigable Then
+            If (spclz2 IsNot Nothing) AndAlso (spclz1 IsNot Nothing) AndAlso end2.IsNavigable Then
                 spclz1.addAssocEnd(party2)
             End If
         Next
@@ -588,19 +590,19 @@ Public Class ObjectsTransformerVisitor
 		Dim end1 As StarUML.IUMLAssociationEnd = assoc.GetConnectionAt(0)
 		Dim end2 As StarUML.IUMLAssociationEnd = assoc.GetConnectionAt(1)
 
-		participant1Classifier = _interfaces(base64toRegistryGuid(end1.Participant.GetGuid))
-		participant2Classifier = _interfaces(base64toRegistryGuid(end2.Participant.GetGuid))
+		_interfaces.TryGetValue(base64toRegistryGuid(end1.Participant.GetGuid), participant1Classifier)
+		_interfaces.TryGetValue(base64toRegistryGuid(end2.Participant.GetGuid), participant2Classifier)
 
 		' An interface participant must not receive an association end. A navigable end2 would
 		' attach party2 to participant 1, so an interface there is fatal. The shared instance is
 		' cleared before throwing.
-		If Not (participant1Classifier Is Nothing) And participant1Classifier.isClass = False And end2.IsNavigable = True Then
+		If Not (participant1Classifier Is Nothing) AndAlso participant1Classifier.isClass = False AndAlso end2.IsNavigable = True Then
 			Dim errMsg As String = "Classifier [" & participant1Classifier.getUMLFullyQualifiedName() & "] that is participating in the association [" & assoc.Name & "] is Interface." & vbNewLine
 			errMsg += "So, associationEnd [" & end2.Name & "] MUST NOT be navigable!"
 			DeleteInstance()
 			Throw New FatalException(errMsg)
 		End If
-		If Not (participant2Classifier Is Nothing) And participant2Classifier.isClass = False And end1.IsNavigable = True Then
+		If Not (participant2Classifier Is Nothing) AndAlso participant2Classifier.isClass = False AndAlso end1.IsNavigable = True Then
 			Dim errMsg As String = "Classifier [" & participant2Classifier.getUMLFullyQualifiedName() & "] that is participating in the association [" & assoc.Name & "] is Interface." & vbNewLine
 			errMsg += "So, associationEnd [" & end1.Name & "] MUST NOT be navigable!"
 			DeleteInstance()

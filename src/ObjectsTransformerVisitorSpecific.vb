@@ -104,7 +104,7 @@ Public Class ObjectsTransformerVisitorSpecific
 
                     ' A missing classifier aborts the whole transformation with FatalException.
                     If (obj.Classifier Is Nothing) Then
-                        ObjectsTransformerVisitor.DeleteInstance()
+                        DeleteInstance()
                         Throw New FatalException("There is no classifier seting for object: " & jobj.Owner.getUMLFullyQualifiedName & jobj.name)
                     End If
                     jobj.classifierPathName = obj.Classifier.Pathname

@@ -6,7 +6,8 @@ Public Class ObjectStructureTests
 
     ''' <summary>
     ''' Package store, generated into the model's code generation path: Cart and Item with an
-    ''' association, an enumeration-typed slot, objects cart1 and item1 linked along it.
+    ''' association, an enumeration-typed slot and an association to the enumeration, objects cart1
+    ''' and item1 linked along it.
     ''' </summary>
     Private Class Store
         Public ReadOnly Model As IUMLModel = Host.NewModel()
@@ -31,6 +32,7 @@ Public Class ObjectStructureTests
             Dim holds As IUMLAssociation = f.CreateAssociation(Pack, Cart, Item)
             Host.Named(holds.GetConnectionAt(0), "cart").Multiplicity = "1"
             Host.Named(holds.GetConnectionAt(1), "items").Multiplicity = "*"
+            f.CreateAssociation(Pack, Cart, state)
             Cart1 = Host.Named(f.CreateObject(Pack, Cart), "cart1")
             f.CreateAttributeLink(Cart1, Total).ValueExpression = "12.5"
             f.CreateAttributeLink(Cart1, cartState).ValueExpression = "OPEN"
