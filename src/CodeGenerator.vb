@@ -556,7 +556,7 @@ Public Class CodeGenerator
         destructors = Me.filterDestructors(ifc)
         Dim i As Integer
         For i = 0 To destructors.Count - 1
-            operstring = fillDestructor(destructors(i), Nothing)
+            operstring &= fillDestructor(destructors(i), Nothing)
         Next
 
         Return operstring
@@ -600,7 +600,8 @@ Public Class CodeGenerator
             End If
 
             ' A missing or empty type falls back to the default type name. A collection type
-            ' becomes the mapped list type, and java List plus the element type are imported.
+            ' becomes the mapped list type, and java List plus the element type are imported. A
+            ' single-valued multiplicity such as "[0..1]" is dropped from the type.
             If fieldTyp Is Nothing OrElse fieldTyp.Equals(String.Empty) Then
                 fieldTyp = JavaNameMapper.getDefaultTypeName()
             ElseIf JavaNameMapper.isCollection(fieldTyp) Then
@@ -609,6 +610,8 @@ Public Class CodeGenerator
                 If Not (a.TemplateType Is Nothing) Then
                     Me.AddToImportList(a.TemplateType)
                 End If
+            Else
+                fieldTyp = JavaNameMapper.verilfyType(fieldTyp)
             End If
 
             fieldName = a.name
@@ -891,6 +894,8 @@ Public Class CodeGenerator
                 If Not (param.TemplateType Is Nothing) Then
                     Me.AddToImportList(param.TemplateType)
                 End If
+            Else
+                typ = JavaNameMapper.verilfyType(typ)
             End If
             s = s & typ & " " & param.name & ", "
 
@@ -930,6 +935,8 @@ Public Class CodeGenerator
                     RetType = param.Type
                     If JavaNameMapper.isCollection(RetType) Then
                         RetType = JavaNameMapper.mapToList(RetType)
+                    Else
+                        RetType = JavaNameMapper.verilfyType(RetType)
                     End If
                 End If
             End If

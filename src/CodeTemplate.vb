@@ -37,6 +37,7 @@ Public Class CodeTemplate
                 ' Two resources with the same short name make Add throw, which fails the type
                 ' initializer.
                 _templateTable.Add(templateName, sr.ReadToEnd)
+                sr.Close()
 
             End If
         Next

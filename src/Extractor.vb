@@ -199,6 +199,8 @@ Public Class Extractor
 
         Catch ex As System.IO.FileNotFoundException
             _fileExisted = False
+        Finally
+            If (sp IsNot Nothing) Then sp.Close()
         End Try
 
     End Sub

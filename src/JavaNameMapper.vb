@@ -29,8 +29,11 @@ Public Class JavaNameMapper
         ' With no resolver, DTDs or external entities referenced by the file are not fetched.
         xm.XmlResolver = Nothing
         Dim reader As SPFileReader = New SPFileReader(full)
-        xm.LoadXml(reader.ReadToEnd)
-        reader.Close()
+        Try
+            xm.LoadXml(reader.ReadToEnd)
+        Finally
+            reader.Close()
+        End Try
         Return xm
     End Function
 
@@ -130,8 +133,8 @@ Public Class JavaNameMapper
             Return False
         End If
         Dim ptn As String
-        ' "[0..1]", "[1]" and "[1..1]" count as collections here too.
-        For Each ptn In New String() {"[]", "[*]", "[0..*]", "[2..*]", "[0..1]", "[1..1]", "[1]", "[1..*]"}
+        ' "[0..1]", "[1]" and "[1..1]" name a single value, not a collection.
+        For Each ptn In New String() {"[]", "[*]", "[0..*]", "[2..*]", "[1..*]"}
             Dim ret As Integer = type.IndexOf(ptn)
             If (ret >= 0) Then
                 Return True

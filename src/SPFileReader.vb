@@ -32,7 +32,7 @@ Public Class SPFileReader
             If Not (Directory.Exists(dirname)) Then
                 Directory.CreateDirectory(dirname)
             End If
-            spstream = New FileStream(fullPath, FileMode.Open)
+            spstream = New FileStream(fullPath, FileMode.Open, FileAccess.Read)
             reader = New StreamReader(spstream)
         Catch ex As IO.FileNotFoundException
             Throw ex

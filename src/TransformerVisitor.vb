@@ -569,12 +569,12 @@ Public Overrides Function visitAssociationClass(ByVal assocclaz As IUMLAssociati
         Dim end2 As IUMLAssociationEnd = assoc.GetConnectionAt(1)
         Dim class1, class2 As JavaInterface
         Dim report1, report2 As String
-        class1 = _interfaces(base64toRegistryGuid(end1.Participant.GetGuid()))
-        class2 = _interfaces(base64toRegistryGuid(end2.Participant.GetGuid()))
+        _interfaces.TryGetValue(base64toRegistryGuid(end1.Participant.GetGuid()), class1)
+        _interfaces.TryGetValue(base64toRegistryGuid(end2.Participant.GetGuid()), class2)
 
         ' A navigable far end would give the interface a field for that end, and a Java interface
         ' cannot hold that state. It is therefore a fatal error.
-        If Not class1 Is Nothing And Not class1.isClass And end2.IsNavigable Then
+        If Not class1 Is Nothing AndAlso Not class1.isClass AndAlso end2.IsNavigable Then
             report1 = "Classifier [" + class1.getUMLFullyQualifiedName() + _
                       "] that is participating in the association [" + assoc.Name + _
                       "] is Interface." + vbCrLf
@@ -583,7 +583,7 @@ Public Overrides Function visitAssociationClass(ByVal assocclaz As IUMLAssociati
             Throw New FatalException(report1)
         End If
 
-        If Not class2 Is Nothing And Not class2.isClass And end1.IsNavigable Then
+        If Not class2 Is Nothing AndAlso Not class2.isClass AndAlso end1.IsNavigable Then
             report2 = "Classifier [" + class2.getUMLFullyQualifiedName() + _
                       "] that is participating in the association [" + assoc.Name + _
                       "] is Interface." + vbCrLf
@@ -643,19 +643,20 @@ Public Overrides Function visitAssociationClass(ByVal assocclaz As IUMLAssociati
             assocEnd1.CustomCollectionName = TaggedValueFetcher.End1CollectionName(assoc)
             assocEnd2.CustomCollectionName = TaggedValueFetcher.End2CollectionName(assoc)
 
-            class1 = _interfaces(base64toRegistryGuid(end1.Participant.GetGuid()))
-            class2 = _interfaces(base64toRegistryGuid(end2.Participant.GetGuid()))
+            ' A participant that is not a class or an interface, such as an enumeration, gives Nothing.
+            _interfaces.TryGetValue(base64toRegistryGuid(end1.Participant.GetGuid()), class1)
+            _interfaces.TryGetValue(base64toRegistryGuid(end2.Participant.GetGuid()), class2)
 
             assocEnd1.ReferedClassObject = class1
             assocEnd2.ReferedClassObject = class2
 
             ' Each end is stored on the opposite participant. If end1 is navigable, class2 gets
-            ' assocEnd1 as a reference to class1.
-            If (Not class1 Is Nothing And end1.IsNavigable) Then
+            ' assocEnd1 as a reference to class1. An end is kept only when both participants are known.
+            If (Not class1 Is Nothing AndAlso Not class2 Is Nothing AndAlso end1.IsNavigable) Then
                 class2.addAssocEnd(assocEnd1)
             End If
 
-            If (Not class2 Is Nothing And end2.IsNavigable) Then
+            If (Not class2 Is Nothing AndAlso Not class1 Is Nothing AndAlso end2.IsNavigable) Then
                 class1.addAssocEnd(assocEnd2)
             End If
         Next

@@ -6,7 +6,7 @@ Public Class JavaGenerationTests
         Return IO.File.ReadAllText(Path.Combine(Host.CodePath(model), file))
     End Function
 
-    ''' <summary>Packages shop and crm: classes, an interface, an enumeration, an association across them.</summary>
+    ''' <summary>Packages shop and crm: classes, an interface, an enumeration, associations across them and to the enumeration.</summary>
     Private Shared Function ShopModel() As IUMLModel
         Dim f As IUMLFactory = Host.Factory
         Dim model As IUMLModel = Host.NewModel()
@@ -28,8 +28,9 @@ Public Class JavaGenerationTests
         f.CreateRealization(shop, order, priced)
         Dim status As IUMLEnumeration = Host.Named(f.CreateEnumeration(shop), "Status")
         Host.Named(f.CreateEnumerationLiteral(status), "NEW")
+        f.CreateAssociation(shop, order, status)
         Dim customer As IUMLClass = Host.Named(f.CreateClass(crm), "Customer")
-        Host.AddAttribute(customer, "name", "String")
+        Host.AddAttribute(customer, "name", "String").Multiplicity = "0..1"
         Dim placed As IUMLAssociation = Host.Named(f.CreateAssociation(shop, order, customer), "placed")
         Host.Named(placed.GetConnectionAt(0), "orders").Multiplicity = "*"
         Host.Named(placed.GetConnectionAt(1), "customer").Multiplicity = "1"
@@ -57,6 +58,7 @@ Public Class JavaGenerationTests
         Assert.Contains("NEW,", Read(model, "shop/Status.java"))
         Dim customer As String = Read(model, "crm/Customer.java")
         Assert.Contains("import shop.Order;", customer)
+        Assert.Contains("public String name;", customer)
         Assert.Contains("public List<Order> orders = new ArrayList<Order>();", customer)
         Dim sources As String() = Directory.GetFiles(Host.CodePath(model), "*.java", SearchOption.AllDirectories)
         Dim javac As Process = Process.Start(New ProcessStartInfo("javac", "-d classes " & String.Join(" ", sources)) With {
