@@ -248,28 +248,9 @@ Public Class ObjectsTransformerVisitor
     ''' throws when fewer than 16 bytes decode. Guid(Byte()) reads the first three groups
     ''' little-endian, so ToString differs from a plain hex dump of the bytes.
     ''' </summary>
-    Public Shared Function base64toRegistryGuid(ByVal base65 As String) As Guid
-        Dim datalistRev(15) As Byte
-        datalistRev(0) = 0
-        datalistRev(1) = 0
-        datalistRev(2) = 0
-        datalistRev(3) = 0
-        datalistRev(4) = 0
-        datalistRev(5) = 0
-        datalistRev(6) = 0
-        datalistRev(7) = 0
-        datalistRev(8) = 0
-        datalistRev(9) = 0
-        datalistRev(10) = 0
-        datalistRev(11) = 0
-        datalistRev(12) = 0
-        datalistRev(13) = 0
-        datalistRev(14) = 0
-        datalistRev(15) = 0
-        Dim datalist() As Byte
-
-        datalist = datalistRev
-        Dim data As Byte() = Convert.FromBase64String(base65)
+    Public Shared Function base64toRegistryGuid(ByVal base64 As String) As Guid
+        Dim datalist(15) As Byte
+        Dim data As Byte() = Convert.FromBase64String(base64)
 
         Array.Copy(data, datalist, 16)
         Dim guid As New Guid(datalist)

@@ -684,7 +684,7 @@ Public Overrides Function visitAssociationClass(ByVal assocclaz As IUMLAssociati
 #End Region
 
 #Region "shared utility functions"
-    Public Shared Function base64toRegistryGuid(ByVal base65 As String) As Guid
+    Public Shared Function base64toRegistryGuid(ByVal base64 As String) As Guid
         Dim def As Guid ' empty guid
         Dim bytesDef() As Byte = def.ToByteArray()
         Dim i As Integer
@@ -695,7 +695,7 @@ Public Overrides Function visitAssociationClass(ByVal assocclaz As IUMLAssociati
         ' The first 16 decoded bytes become the Guid in the byte order expected by the
         ' Guid(Byte()) constructor. Extra bytes are ignored, and fewer than 16 make Array.Copy
         ' throw.
-        Dim bytesOld() As Byte = System.Convert.FromBase64String(base65)
+        Dim bytesOld() As Byte = System.Convert.FromBase64String(base64)
         Array.Copy(bytesOld, bytesDef, 16)
         Dim gid As Guid = New Guid(bytesDef)
         Return gid
