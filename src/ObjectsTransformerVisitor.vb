@@ -258,21 +258,18 @@ Public Class ObjectsTransformerVisitor
     End Function
 
     ''' <summary>
-    ''' Visibility 3 gives no modifier, which is package-private in Java. Values outside 0 to 3
-    ''' throw.
+    ''' Package visibility gives no modifier, which is package-private in Java. Any other value
+    ''' throws.
     ''' </summary>
     Private Function getVisibilityString(ByVal vis As Integer) As String
         Select Case vis
-            Case 0
-                'public
+            Case StarUML.UMLVisibilityKind.vkPublic
                 Return "public"
-            Case 1
-                'protected
+            Case StarUML.UMLVisibilityKind.vkProtected
                 Return "protected"
-            Case 2
-                'private
+            Case StarUML.UMLVisibilityKind.vkPrivate
                 Return "private"
-            Case 3
+            Case StarUML.UMLVisibilityKind.vkPackage
                 'implementation
                 Return ""
             Case Else
