@@ -2,11 +2,10 @@ Imports StarUML
 Imports System.Runtime.InteropServices
 
 ''' <summary>
-''' The three GUIDs here are, in order, class, interface and events, and must stay equal to ClassId,
-''' InterfaceId and EventsId below. Changing any of them changes the COM identity that registered
-''' clients use.
+''' The three GUIDs here are, in order, class, interface and events. Changing any of them changes
+''' the COM identity that registered clients use.
 ''' </summary>
-<ComClass("1026A6A8-B974-4e2a-9E0E-3384C2D98235", "0EC1D725-1133-4ed6-8C00-7121D5584FEF", "764FD0F7-A45F-495d-92DD-2F354C6A3608")> _
+<ComClass(TorvoRixAddInClass.ClassId, TorvoRixAddInClass.InterfaceId, TorvoRixAddInClass.EventsId)> _
 Public Class TorvoRixAddInClass
     Inherits System.EnterpriseServices.ServicedComponent
     Implements StarUML.IStarUMLAddIn
