@@ -522,7 +522,7 @@ Public Class CodeGenerator
         If ifc Is Nothing Then Return l
 
         For i = 0 To ifc.Operations.Count - 1
-            oper = CType(ifc.Operations(i), javaOperation)
+            oper = ifc.Operations(i)
             If Me.isDestructor(oper) Then
                 l.Add(oper)
             End If

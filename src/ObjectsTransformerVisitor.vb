@@ -529,7 +529,7 @@ Public Class ObjectsTransformerVisitor
         While (clz IsNot Nothing)
             cls2 = obj2._myClass
             For index = 0 To clz.AssocEnds.Count - 1
-                aend = CType(clz.AssocEnds(index), javaAssocEnd)
+                aend = clz.AssocEnds(index)
                 While (cls2 IsNot Nothing)
                     If aend.ReferedClassObject Is cls2 Then
                         res.Add(aend)

@@ -37,7 +37,7 @@ Public Class SOLoistCodeGenerator
         For i = 0 To ifc.Attribs.Count - 1
             Dim template As New CodeTemplate("jField")
 
-            With CType(ifc.Attribs.Item(i), javaAttibute)
+            With ifc.Attribs.Item(i)
                 visibility = .Visibility
                 ' Reset on every pass because the variables are declared outside the loop.
                 If .IsStatic Then sStatic = " static" Else sStatic = String.Empty
@@ -188,7 +188,7 @@ Public Class SOLoistCodeGenerator
         methods &= vbCrLf & "    public static final class " & ClassName & " {" & vbCrLf
         For i = 0 To cls.Attribs.Count - 1
             template = New CodeTemplate("jField")
-            attribute = CType(cls.Attribs.Item(i), javaAttibute)
+            attribute = cls.Attribs.Item(i)
             defaultValue = " = " & repositoryClassName & ".getProperty(FQPropertyNames." & attribute.name & ")"
             template.Add("$FieldDoc$", "")
             template.Add("$Visibility$", "public")
@@ -242,7 +242,7 @@ Public Class SOLoistCodeGenerator
         methods += vbCrLf & "    public static final class FQPropertyNames {" & vbCrLf
         For i = 0 To cls.Attribs.Count - 1
             Dim template As New CodeTemplate("jField")
-            With CType(cls.Attribs.Item(i), javaAttibute)
+            With cls.Attribs.Item(i)
                 ' Attributes take the UML name of their Owner, while association ends below take
                 ' the class being generated.
                 defaultValue = " = """ & .Owner.getUMLFullyQualifiedName() & PluginConstants.UML_NAME_SEPARATOR & .name & """"
