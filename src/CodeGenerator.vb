@@ -152,7 +152,6 @@ Public Class CodeGenerator
         Dim TimeStamp As String = getTimeStamp()
         Dim fields As String = String.Empty
         Dim head As String = String.Empty
-        Dim procedures As String = String.Empty
 
         Dim template As CodeTemplate
         'sekcja standardowych wcisniec importow
@@ -548,8 +547,6 @@ Public Class CodeGenerator
     End Function
 
     Protected Overridable Function fillDestructors(ByVal ifc As javaClass) As String
-        Dim s As String = ""
-
         Dim destructors As javaModelCollection(Of javaOperation)
         Dim operstring As String = String.Empty
 
@@ -679,9 +676,7 @@ Public Class CodeGenerator
         Dim operBody As String = String.Empty
 
         Dim operName As String
-        Dim operArguments As String = String.Empty
         Dim operThrowsPart As String = String.Empty
-        Dim methodID As String = method.guid.ToString()
         Dim preservedThrows As String = String.Empty
         'doc part
         operName = method.name
@@ -725,7 +720,6 @@ Public Class CodeGenerator
         Dim doc As String
         Dim operName As String
         Dim operArguments As String
-        Dim operType As String
         Dim operThrowsPart As String
         Dim preservedThrows As String
 
@@ -867,7 +861,6 @@ Public Class CodeGenerator
     Protected Overridable Function fillParamList(ByVal params As javaModelCollection(Of javaParameter)) As String
 
         Dim s As String = ""
-        Dim indent As String = Space(4)
         Dim i As Integer
         Dim typ As String
         Dim param As javaParameter
@@ -949,7 +942,6 @@ Public Class CodeGenerator
 
     Protected Function fillThrowsList(ByVal throws As javaModelCollection(Of JavaClassifier)) As String
         Dim s As String = String.Empty
-        Dim indent As String = Space(4)
         Dim i As Integer
         Dim typ As String
         Dim param As JavaClassifier
@@ -1006,7 +998,6 @@ Public Class CodeGenerator
         'komentarz generacji klasy w kazdej z linijek
         Dim r As String = "/**" & vbNewLine
 
-        Dim i As Integer
         Dim lines As System.Collections.Specialized.StringCollection
         lines = Me.splitToLines(text, 70)
         Dim s As String

@@ -23,21 +23,16 @@ Public Class ErrorsAndWarningsDialog
         Dim errText As RichTextBox = errTab.Controls(0)
         Dim warnText As RichTextBox = warnTab.Controls(0)
 
-        Dim count As Integer = 1
-        Dim count2 As Integer = 1
-
         ' Each entry gets an "@ " prefix and a blank line after it, so the text starts with a
         ' blank line even when the log is empty.
         Dim lmname As String = vbCrLf
         Dim lmname2 As String = vbCrLf
         While errEnum.MoveNext()
             lmname = lmname + "@ " + errEnum.Current + vbCrLf + vbCrLf
-            count = count + 1
         End While
         errText.Text = lmname
         While warnEnum.MoveNext()
             lmname2 = lmname2 + "@ " + warnEnum.Current + vbCrLf + vbCrLf
-            count2 = count2 + 1
         End While
         warnText.Text = lmname2
 

@@ -114,7 +114,7 @@ Public Class Extractor
 
         ' loop through the lines
         Dim sp As SPFileReader
-        Dim line, name As String
+        Dim line As String
         sp = Nothing
         Dim col As New List(Of String)
         'If the file does not exist, we return an empty array of 

@@ -132,7 +132,6 @@ Public Class ObjectsCodeGenerator
         Dim initializerMethod As javaOperation
         Dim mainMethod As javaOperation
         Dim param As javaParameter
-        Dim initalizerPackage As New JavaPackage
         ' The file location comes from codeGenerationPath in generateClass, not from this Path or
         ' Owner.
         initalizerClass.Path = "myPackage\"

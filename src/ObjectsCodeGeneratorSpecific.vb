@@ -60,7 +60,6 @@ Public Class ObjectsCodeGeneratorSpecific
         initalizerClass.name = p.name + "Initializer"
 
 
-        Dim initalizerPackage As New JavaPackage
         initalizerClass.Path = "myPackage\"
         initalizerClass.Owner = New JavaPackage
 
@@ -218,8 +217,6 @@ Public Class ObjectsCodeGeneratorSpecific
             ' ok here is a hack we need to loop through link of association class construct
             ' and produce appropriate param list eather through temp param list or something
             ' move to GuiUtils.createBinding
-            Dim downcast As String = "hop"
-            Dim downcastpath As String = "downcastpath"
 
             ' hop and downcast are written as raw, unquoted Java arguments.
             init_body = init_body & "  " & ident & "GUIUtilities.createBinding(" & getObjectNamePrefix(lnk.Object1) & "_" & lnk.Object1.name & ",""" & lnk.Slot1 & """," & getObjectNamePrefix(lnk.Object2) & "_" & lnk.Object2.name & ",""" & lnk.Slot2 & """," & lnk.hop & "," & lnk.downcast & ");" & vbCrLf

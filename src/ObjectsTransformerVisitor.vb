@@ -521,7 +521,7 @@ Public Class ObjectsTransformerVisitor
     ''' and gets Nothing.
     ''' </summary>
     Private Function getAsocEnd(ByRef obj1 As JavaObject, ByRef obj2 As JavaObject) As javaAssocEnd
-        Dim index, jndex As Integer
+        Dim index As Integer
         Dim res As New List(Of javaAssocEnd)
         Dim cls2 As javaClass
         Dim aend As javaAssocEnd

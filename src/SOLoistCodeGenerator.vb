@@ -49,7 +49,6 @@ Public Class SOLoistCodeGenerator
                 ConstantName = .name
                 value = .InitialValue
 
-                Dim fqName As String = .Owner.getUMLFullyQualifiedName() & PluginConstants.UML_NAME_SEPARATOR & ConstantName
                 Dim javaType As String = String.Empty
                 Dim isEnumeration As Boolean = False
 
@@ -202,7 +201,6 @@ Public Class SOLoistCodeGenerator
             methods &= "        " & template.ToString().Trim() & vbNewLine
         Next
 
-        Dim DefaultAssocEndCollection = String.Empty
         For Each assoc In cls.AssocEnds
             ' Or does not short-circuit, so ReferedClassObject must be set even when the owning
             ' class is TRANSITORY. Skipped ends are the ones fillAssocEnds hands to the base
@@ -257,7 +255,6 @@ Public Class SOLoistCodeGenerator
             End With
         Next
 
-        Dim DefaultAssocEndCollection = String.Empty
         For Each assoc As javaAssocEnd In cls.AssocEnds
             If assoc.ReferedClassObject.Persistence = Persistence.TRANSITORY Or cls.Persistence = Persistence.TRANSITORY Then
                 Continue For
@@ -376,11 +373,8 @@ Public Class SOLoistCodeGenerator
     ''' </summary>
     Protected Overrides Function fillJavaConstructor(ByVal method As javaOperation, ByVal owner As javaClass, ByVal body As String) As String
         Dim template As CodeTemplate = New CodeTemplate("jSOLoistConstructor")
-        Dim ConstructorName, Includes As String
-        Includes = String.Empty
+        Dim ConstructorName As String
 
-        Dim SignatureDoc As String = String.Empty
-        Dim InitialiseBody As String = String.Empty
         ConstructorName = owner.name
         template.Add("$MethodDoc$", String.Empty)
         template.Add("$MethodName$", ConstructorName)
@@ -558,8 +552,6 @@ Public Class SOLoistCodeGenerator
     ''' </summary>
     Protected Function makeDestroyArgumentList(ByVal inputParams As javaModelCollection(Of javaParameter)) As String
         Dim i As Integer
-        Dim result As String = String.Empty
-        Dim paramsString As String = "new Class<?>[] {"
         Dim valuesString As String = String.Empty
         Dim param As String = String.Empty
         If inputParams.Count = 0 Then Return "null"

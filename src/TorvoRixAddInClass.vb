@@ -245,7 +245,6 @@ Public Class TorvoRixAddInClass
 
     Private Sub generateObjects(ByVal m As StarUML.IModel, ByVal x As Integer, ByVal cgType As CodeGeneratorType)
         Dim host As New StarUMLHost(_starDomain)
-        Dim selectedElement As JavaModelElement = Nothing
 
         ' The visitor is a singleton, so it is dropped before use and a fresh instance is built.
         ' State from an earlier run cannot leak into this one.
@@ -268,7 +267,6 @@ Public Class TorvoRixAddInClass
 
     Private Sub generateObjectsSpecific(ByVal m As StarUML.IModel, ByVal x As Integer, ByVal cgType As CodeGeneratorType)
         Dim host As New StarUMLHost(_starDomain)
-        Dim selectedElement As JavaModelElement = Nothing
 
         If Not ObjectsTransformerVisitorSpecific.Instance Is Nothing Then
             ObjectsTransformerVisitorSpecific.DeleteInstance()
