@@ -428,27 +428,27 @@ Public Class CodeGenerator
         Dim TimeStamp As String = getTimeStamp()
         Dim template As New CodeTemplate("jEnumeration")
         template.add("$TimeStamp$", TimeStamp)
-        Dim iendId As String = eenum.guid.ToString()
+        Dim enumId As String = eenum.guid.ToString()
 
         Dim packageDeclaration As String = "package " & eenum.getJavaPackageName() + ";" & vbNewLine
         template.add("$PackageDeclaration$", packageDeclaration)
 
-        Dim declarationBegin As String = _extractor.getSectionByID(iendId, javaMarkers.FileBegin)
+        Dim declarationBegin As String = _extractor.getSectionByID(enumId, javaMarkers.FileBegin)
         template.add("$PreservedFileBegin$", declarationBegin)
 
-        Dim eendDoc As String = GetClassJavaDoc(eenum.Documentation, "")
-        template.add("$EnumDoc$", eendDoc)
+        Dim enumDoc As String = GetClassJavaDoc(eenum.Documentation, "")
+        template.add("$EnumDoc$", enumDoc)
 
-        Dim eendName As String = eenum.name
-        template.add("$EnumName$", eendName)
+        Dim enumName As String = eenum.name
+        template.add("$EnumName$", enumName)
 
-        Dim eendLiterals As String = Me.fillEnumLiterals(eenum)
-        template.add("$EnumLiterals$", eendLiterals)
+        Dim enumLiterals As String = Me.fillEnumLiterals(eenum)
+        template.add("$EnumLiterals$", enumLiterals)
 
-        Dim additionalCode As String = _extractor.getSectionByID(iendId, javaMarkers.Additional)
+        Dim additionalCode As String = _extractor.getSectionByID(enumId, javaMarkers.Additional)
         template.add("$Additional$", additionalCode)
 
-        Dim fileTrailer As String = _extractor.getSectionByID(iendId, javaMarkers.FileEnd)
+        Dim fileTrailer As String = _extractor.getSectionByID(enumId, javaMarkers.FileEnd)
         template.add("$PreservedFileEnd$", fileTrailer)
 
         Dim stdInc As CodeTemplate

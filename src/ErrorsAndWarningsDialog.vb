@@ -25,16 +25,16 @@ Public Class ErrorsAndWarningsDialog
 
         ' Each entry gets an "@ " prefix and a blank line after it, so the text starts with a
         ' blank line even when the log is empty.
-        Dim lmname As String = vbCrLf
-        Dim lmname2 As String = vbCrLf
+        Dim errMessages As String = vbCrLf
+        Dim warnMessages As String = vbCrLf
         While errEnum.MoveNext()
-            lmname = lmname + "@ " + errEnum.Current + vbCrLf + vbCrLf
+            errMessages = errMessages + "@ " + errEnum.Current + vbCrLf + vbCrLf
         End While
-        errText.Text = lmname
+        errText.Text = errMessages
         While warnEnum.MoveNext()
-            lmname2 = lmname2 + "@ " + warnEnum.Current + vbCrLf + vbCrLf
+            warnMessages = warnMessages + "@ " + warnEnum.Current + vbCrLf + vbCrLf
         End While
-        warnText.Text = lmname2
+        warnText.Text = warnMessages
 
     End Sub
 

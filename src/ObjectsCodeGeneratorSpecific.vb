@@ -259,7 +259,7 @@ Public Class ObjectsCodeGeneratorSpecific
         ' finding parent association end
         Dim parentClass As javaClass = childObj.OwnerObject._myClass
 
-        Dim cjh As javaClass = childObj._myClass
+        Dim childClass As javaClass = childObj._myClass
 
         Dim i As Integer
         If flag = 0 Then
@@ -267,7 +267,7 @@ Public Class ObjectsCodeGeneratorSpecific
             ' so an end found in a base class wins. Returns "" when none matches.
             While parentClass IsNot Nothing
                 For i = 0 To parentClass.AssocEnds.Count - 1
-                    If parentClass.AssocEnds(i).ReferedClassObject Is cjh AndAlso parentClass.AssocEnds(i).Multiplicity.Equals("*") Then
+                    If parentClass.AssocEnds(i).ReferedClassObject Is childClass AndAlso parentClass.AssocEnds(i).Multiplicity.Equals("*") Then
                         assocEndName = parentClass.AssocEnds(i).name
                     End If
                 Next
@@ -275,14 +275,14 @@ Public Class ObjectsCodeGeneratorSpecific
             End While
             Return assocEndName
         Else
-            While cjh IsNot Nothing
-                For i = 0 To cjh.AssocEnds.Count - 1
-                    If cjh.AssocEnds(i).ReferedClassObject Is cjh AndAlso cjh.AssocEnds(i).ReferedClassObject Is parentClass AndAlso cjh.AssocEnds(i).Multiplicity.Equals("1") Then
+            While childClass IsNot Nothing
+                For i = 0 To childClass.AssocEnds.Count - 1
+                    If childClass.AssocEnds(i).ReferedClassObject Is childClass AndAlso childClass.AssocEnds(i).ReferedClassObject Is parentClass AndAlso childClass.AssocEnds(i).Multiplicity.Equals("1") Then
                         assocEndName1 = parentClass.AssocEnds(i).name
 
                     End If
                 Next
-                cjh = cjh.BaseClass
+                childClass = childClass.BaseClass
             End While
         End If
         Return assocEndName1

@@ -17,7 +17,7 @@ Public Class SOLoistCodeGenerator
     End Sub
 
     Protected Overrides Function fillFields(ByVal ifc As JavaInterface) As String
-        Dim Form As String
+        Dim fqTypeName As String
         Dim i As Integer
         Dim visibility, sStatic, ConstantName, dType, value, Final, defaultAttributes As String
         visibility = ""
@@ -115,8 +115,8 @@ Public Class SOLoistCodeGenerator
         Next
         ' CLASSIFIER's initializer reads FQ_TYPE_NAME by simple name, and Java rejects forward
         ' references in static initializers, so FQ_TYPE_NAME must be written first.
-        Form = GetFQTypeName(ifc.getUMLFullyQualifiedName(), "class")
-        fieldSection += vbCrLf + Form + vbCrLf
+        fqTypeName = GetFQTypeName(ifc.getUMLFullyQualifiedName(), "class")
+        fieldSection += vbCrLf + fqTypeName + vbCrLf
 
         fieldSection += vbCrLf & GetClassRef() & vbCrLf
 

@@ -240,14 +240,14 @@ Public Overrides Function visitAssociationClass(ByVal assocclaz As IUMLAssociati
     ''' </summary>
     Protected Sub CheckTypeReferencing(ByRef type As JavaClassifier, ByRef clazz As JavaClassifier)
         If (Not type Is Nothing) Then
-            Dim tmpNAMEtype As Boolean
-            Dim tmpNAMEclazz As Boolean
-            tmpNAMEtype = type.getJavaPackageName() Is Nothing _
+            Dim typeInUnnamedPackage As Boolean
+            Dim clazzInNamedPackage As Boolean
+            typeInUnnamedPackage = type.getJavaPackageName() Is Nothing _
                    Or type.getJavaPackageName().Equals(String.Empty)
-            tmpNAMEclazz = Not (clazz.getJavaPackageName() Is Nothing _
+            clazzInNamedPackage = Not (clazz.getJavaPackageName() Is Nothing _
                 Or clazz.getJavaPackageName().Equals(String.Empty))
 
-            If (tmpNAMEtype And tmpNAMEclazz) Then
+            If (typeInUnnamedPackage And clazzInNamedPackage) Then
 
                 Throw New FatalException("ERROR: Type [" +
                 type.name + "], defined in an unnamed package is referenced " +
