@@ -17,10 +17,10 @@ Public Class CheckStarter
     End Sub
 
     ''' <summary>
-    ''' x chooses which kind of element in m is visited; a value matching no case visits nothing.
+    ''' kind chooses which element of m is visited; a value matching no case visits nothing.
     ''' </summary>
-    Private Sub accepting(ByVal visitor As StarUMLVisitor, ByVal m As IModel, ByVal x As Integer)
-        Select Case x
+    Private Sub accepting(ByVal visitor As StarUMLVisitor, ByVal m As IModel, ByVal kind As Integer)
+        Select Case kind
             Case Selected.sPackage
                 shost.acceptPackage(visitor, m)
             Case Selected.sClass
@@ -41,32 +41,32 @@ Public Class CheckStarter
     ''' the next run collects again. Naming runs first, so the model and Java checks see the
     ''' generated names and types.
     ''' </summary>
-    Public Sub checkSelected(ByVal m As IModel, ByVal x As Integer)
+    Public Sub checkSelected(ByVal m As IModel, ByVal kind As Integer)
         init()
         'If checks options set...
         'Call visitor.
         If (ReadOptions.NameGeneratorOn) Then
-            Dim atvi As ChangeModelVisitor = New ChangeModelVisitor
-            accepting(atvi, m, x)
+            Dim cmv As ChangeModelVisitor = New ChangeModelVisitor
+            accepting(cmv, m, kind)
         End If
 
         If (ReadOptions.ModelOn()) Then
             Dim mv As ModelVisitor = New ModelVisitor
-            accepting(mv, m, x)
+            accepting(mv, m, kind)
         End If
 
         If (ReadOptions.JavaOn) Then
             Dim jv As JavaVisitor = New JavaVisitor
-            accepting(jv, m, x)
+            accepting(jv, m, kind)
         End If
 
         ending()
     End Sub
 
-    Public Sub autoNameSelected(ByVal m As IModel, ByVal x As Integer)
+    Public Sub autoNameSelected(ByVal m As IModel, ByVal kind As Integer)
         init()
-        Dim atvi As ChangeModelVisitor = New ChangeModelVisitor
-        accepting(atvi, m, x)
+        Dim cmv As ChangeModelVisitor = New ChangeModelVisitor
+        accepting(cmv, m, kind)
         ending()
     End Sub
 

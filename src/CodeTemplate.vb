@@ -10,7 +10,7 @@ Public Class CodeTemplate
     Private Shared _templateTable As New SortedList(Of String, String)
     Private _code As String
     Private _templateName As String
-    Private _ld As SortedList(Of String, String)
+    Private _symbols As SortedList(Of String, String)
 
     Shared Sub New()
         Dim resourceName As String
@@ -50,7 +50,7 @@ Public Class CodeTemplate
         End If
         _code = _templateTable(templateName)
         _templateName = templateName
-        _ld = New SortedList(Of String, String)
+        _symbols = New SortedList(Of String, String)
     End Sub
 
     Public Overrides Function ToString() As String
@@ -74,12 +74,12 @@ Public Class CodeTemplate
     Public Sub add(ByVal key As String, ByVal value As String)
         ' A key added twice throws. Symbols are sorted by key, so they are replaced in key order,
         ' not in the order they were added.
-        _ld.Add(key, value)
+        _symbols.Add(key, value)
     End Sub
 
     Private Sub processSymbols()
         Dim i As IEnumerator(Of KeyValuePair(Of String, String))
-        i = _ld.GetEnumerator
+        i = _symbols.GetEnumerator
         Dim currentKey As KeyValuePair(Of String, String)
 
 
@@ -90,7 +90,7 @@ Public Class CodeTemplate
             Replace(currentKey.Key, currentKey.Value)
         Loop
 
-        _ld.Clear()
+        _symbols.Clear()
 
 
     End Sub

@@ -31,8 +31,8 @@ Public Class InheritedMethods
         For i As Integer = 0 To count - 1
             ' Every client dependency is treated as a realization of an interface.
             Dim inter As IUMLInterface = claz.GetClientDependencyAt(i).Supplier
-            Dim counto As Integer = inter.GetOperationCount()
-            For j As Integer = 0 To counto - 1
+            Dim operCount As Integer = inter.GetOperationCount()
+            For j As Integer = 0 To operCount - 1
                 Dim oper As IUMLOperation = inter.GetOperationAt(j)
                 ' Every interface operation is candidate; from parent classes only abstract ones
                 ' are.
@@ -46,8 +46,8 @@ Public Class InheritedMethods
         For i As Integer = 0 To count - 1
             ' Only direct parents are read; operations further up are not copied here.
             Dim cl As IUMLClass = claz.GetGeneralizationAt(i).Parent
-            Dim counto As Integer = cl.GetOperationCount()
-            For j As Integer = 0 To counto - 1
+            Dim operCount As Integer = cl.GetOperationCount()
+            For j As Integer = 0 To operCount - 1
                 Dim oper As IUMLOperation = cl.GetOperationAt(j)
                 If oper.IsAbstract Then
                     testAddOperation(oper)

@@ -52,7 +52,7 @@ Public Class JavaNameMapper
 
     Private Shared Sub calcTypeArray(ByVal doc As XmlDocument, ByVal listName As String)
         Dim prop As String
-        Dim ea As String
+        Dim value As String
         Dim node As XmlNode
 
         ' Each load replaces the whole map. Add throws on a repeated NAME, and a DATATYPE lacking
@@ -65,8 +65,8 @@ Public Class JavaNameMapper
         For i = 0 To classes.Count - 1
             node = classes.Item(i)
             prop = node.Item("NAME").InnerText
-            ea = node.Item("VALUE").InnerText
-            mapList.Add(prop, ea)
+            value = node.Item("VALUE").InnerText
+            mapList.Add(prop, value)
         Next
 
     End Sub

@@ -66,7 +66,7 @@ Public Class TorvoRixAddInClass
     ''' Logger.Errors is empty, so any error logged earlier in the same action suppresses output. If
     ''' the transform returns False, selectedElement stays Nothing.
     ''' </summary>
-    Private Sub generateSelected(ByVal m As StarUML.IModel, ByVal x As Integer, ByVal cgType As CodeGeneratorType)
+    Private Sub generateSelected(ByVal m As StarUML.IModel, ByVal kind As Integer, ByVal cgType As CodeGeneratorType)
         Dim host As New StarUMLHost(_starDomain)
         Dim selectedElement As JavaModelElement = Nothing
         host.accept(CollectVisitor.Instance)
@@ -74,7 +74,7 @@ Public Class TorvoRixAddInClass
         Dim cg As CodeGenerator
         If host.accept(ts) Then
             _javaDom = ts.getJavaDomain()
-            Select Case x
+            Select Case kind
                 Case Selected.sPackage
                     selectedElement = ts.getJavaPackage(m.GetGuid())
                 Case Selected.sClass
@@ -91,7 +91,7 @@ Public Class TorvoRixAddInClass
 
         If Logger.Errors.isEmpty() Then
             cg = CodeGeneratorFactory.createCodeGenerator(cgType, _javaDom)
-            Select Case x
+            Select Case kind
                 Case Selected.sPackage
                     cg.generatePackage(selectedElement)
                 Case Selected.sClass
@@ -243,7 +243,7 @@ Public Class TorvoRixAddInClass
         End If
     End Sub
 
-    Private Sub generateObjects(ByVal m As StarUML.IModel, ByVal x As Integer, ByVal cgType As CodeGeneratorType)
+    Private Sub generateObjects(ByVal m As StarUML.IModel, ByVal kind As Integer, ByVal cgType As CodeGeneratorType)
         Dim host As New StarUMLHost(_starDomain)
 
         ' The visitor is a singleton, so it is dropped before use and a fresh instance is built.
@@ -265,7 +265,7 @@ Public Class TorvoRixAddInClass
 
     End Sub
 
-    Private Sub generateObjectsSpecific(ByVal m As StarUML.IModel, ByVal x As Integer, ByVal cgType As CodeGeneratorType)
+    Private Sub generateObjectsSpecific(ByVal m As StarUML.IModel, ByVal kind As Integer, ByVal cgType As CodeGeneratorType)
         Dim host As New StarUMLHost(_starDomain)
 
         If Not ObjectsTransformerVisitorSpecific.Instance Is Nothing Then

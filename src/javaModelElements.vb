@@ -165,7 +165,7 @@ Public Class javaClass
 
         Dim result As javaModelCollection(Of javaOperation) = New javaModelCollection(Of javaOperation)
         Dim opers As javaModelCollection(Of javaOperation) = MyBase.getAllOperations()
-        Dim oo As javaModelCollection(Of javaOperation)
+        Dim baseOperations As javaModelCollection(Of javaOperation)
         Dim i As Integer
 
         For i = 0 To opers.Count - 1
@@ -173,9 +173,9 @@ Public Class javaClass
         Next
 
         If Not BaseClass Is Nothing Then
-            oo = BaseClass.getAllOperations
-            For i = 0 To oo.Count - 1
-                result.Add(oo(i))
+            baseOperations = BaseClass.getAllOperations
+            For i = 0 To baseOperations.Count - 1
+                result.Add(baseOperations(i))
             Next
         End If
         Return result
@@ -187,7 +187,7 @@ Public Class javaClass
     Public Overrides Function getAllInheritedOperations() As javaModelCollection(Of javaOperation)
 
         Dim result As javaModelCollection(Of javaOperation) = New javaModelCollection(Of javaOperation)
-        Dim inters, oo As javaModelCollection(Of javaOperation)
+        Dim inters, baseOperations As javaModelCollection(Of javaOperation)
         Dim i, j As Integer
 
             If Not Interfaces Is Nothing Then
@@ -200,9 +200,9 @@ Public Class javaClass
             End If
 
         If Not BaseClass Is Nothing Then
-            oo = BaseClass.getAllOperations
-            For i = 0 To oo.Count - 1
-                result.Add(oo(i))
+            baseOperations = BaseClass.getAllOperations
+            For i = 0 To baseOperations.Count - 1
+                result.Add(baseOperations(i))
             Next
         End If
         Return result
