@@ -18,7 +18,7 @@ Public Class TaggedValueFetcher
         ' Any failure, including an unset model, is reported as a missing tag and stops the
         ' transformation. The original exception message is not kept.
         Try
-            result = starDomain.GetTaggedValueAsString("TorvoRix", tagSetName, tagName)
+            result = starDomain.GetTaggedValueAsString(profileName, tagSetName, tagName)
         Catch e As Exception
             Throw New FatalException("Error: Tagged value [" + tagName + "] not found" + vbCrLf + _
                                           "Import TorvoRix profile (Ctrl-F8)")
