@@ -253,8 +253,7 @@ Public Class ObjectsTransformerVisitor
         Dim data As Byte() = Convert.FromBase64String(base64)
 
         Array.Copy(data, datalist, 16)
-        Dim guid As New Guid(datalist)
-        Return guid
+        Return New Guid(datalist)
     End Function
 
     ''' <summary>

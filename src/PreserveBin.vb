@@ -10,10 +10,8 @@ Public Class PreserveBin
         col.Add(preserveSection)
     End Sub
 
-    Public Shared Sub log(ByVal domainPath As String)
+    Public Shared Sub log(ByVal fileName As String)
         Dim i As Integer
-        Dim fileName As String
-        fileName = domainPath
         ' Append mode keeps earlier logs in the same file.
         Dim writer As New SPFileWriter(fileName, IO.FileMode.Append)
         For i = 0 To col.Count - 1

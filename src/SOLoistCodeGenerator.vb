@@ -480,8 +480,7 @@ Public Class SOLoistCodeGenerator
     ''' Returns every operation of the class, unfiltered.
     ''' </summary>
     Protected Function getInheritedConstructors(ByVal clazz As javaClass) As javaModelCollection(Of javaOperation)
-        Dim allOperations As javaModelCollection(Of javaOperation) = clazz.getAllOperations
-        Return allOperations
+        Return clazz.getAllOperations
     End Function
 
     ''' <summary>

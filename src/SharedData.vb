@@ -6,8 +6,7 @@ Public Class SharedData
     Public Shared Function assocEndNameText(ByVal assocEnd As IUMLAssociationEnd) As String
         ' The class named is the participant on the other side, because that class holds this end
         ' as a member. For an end "wheels" it gives "wheels in class ::Model::Car".
-        Dim text As String = assocEnd.Name + " in class " + assocEnd.GetOtherSide.Participant.Pathname
-        Return text
+        Return assocEnd.Name + " in class " + assocEnd.GetOtherSide.Participant.Pathname
     End Function
 
     ''' <summary>
@@ -28,8 +27,7 @@ Public Class SharedData
 
     'methods to generate unique name
     Public Shared Function genRetParamName() As String
-        Dim name As String = "ReturnParameter"
-        Return name
+        Return "ReturnParameter"
     End Function
 
     Public Shared Function genAssEndName(ByVal assocEnd As IUMLAssociationEnd) As String

@@ -697,8 +697,7 @@ Public Overrides Function visitAssociationClass(ByVal assocclaz As IUMLAssociati
         ' throw.
         Dim bytesOld() As Byte = System.Convert.FromBase64String(base64)
         Array.Copy(bytesOld, bytesDef, 16)
-        Dim gid As Guid = New Guid(bytesDef)
-        Return gid
+        Return New Guid(bytesDef)
     End Function
 
     Public Shared Function getFullDomainPath(ByVal el As IUMLModelElement) As String
